@@ -24,20 +24,20 @@ Partial Public Class DSR
                 ' The first row must be the header row, with cells 0 to 4 all non-blank after
                 ' trimming, or the method returns Nothing. Only the first row is checked here,
                 ' because the loop either jumps to StartLine or returns.
-                Dim flg11 As Boolean = textRow.cells.Item(0).Trim <> "" And textRow.cells.Item(1).Trim <> "" _
-                    And textRow.cells.Item(2).Trim <> "" And textRow.cells.Item(3).Trim <> "" _
-                And textRow.cells.Item(4).Trim <> ""
+                Dim flg11 As Boolean = textRow.cells(0).Trim <> "" And textRow.cells(1).Trim <> "" _
+                    And textRow.cells(2).Trim <> "" And textRow.cells(3).Trim <> "" _
+                And textRow.cells(4).Trim <> ""
 
                 If flg11 Then
                     ' Blankness was tested on trimmed text, but the stored values keep any
                     ' surrounding spaces.
-                    root.name = StringUtility.nullToEmptyString(textRow.cells.Item(0).ToString())
-                    root.type = StringUtility.nullToEmptyString(textRow.cells.Item(1).ToString())
-                    root.schemaVersion = StringUtility.nullToEmptyString(textRow.cells.Item(2).ToString())
+                    root.name = StringUtility.nullToEmptyString(textRow.cells(0).ToString())
+                    root.type = StringUtility.nullToEmptyString(textRow.cells(1).ToString())
+                    root.schemaVersion = StringUtility.nullToEmptyString(textRow.cells(2).ToString())
 
                     root.CommonHeader = New ClsDSR.DataSetCommonHeader()
-                    root.CommonHeader.OrganizationId = StringUtility.nullToEmptyString(textRow.cells.Item(3).ToString())
-                    root.CommonHeader.DataSetDate = StringUtility.nullToEmptyString(textRow.cells.Item(4).ToString())
+                    root.CommonHeader.OrganizationId = StringUtility.nullToEmptyString(textRow.cells(3).ToString())
+                    root.CommonHeader.DataSetDate = StringUtility.nullToEmptyString(textRow.cells(4).ToString())
 
                     ' The header element is created empty, and no cell feeds it.
                     root.DF_DSR_Header = New ClsDSR.DF_DSRDF_DSR_Header()
@@ -45,14 +45,14 @@ Partial Public Class DSR
 
                     'Add 2015/12/29 拡張項目②
                     isBlankRow = ((textRows.Length = 1) And
-                        (textRow.cells.Item(5).ToString + textRow.cells.Item(6).ToString + textRow.cells.Item(7).ToString + textRow.cells.Item(8).ToString +
-                        textRow.cells.Item(9).ToString + textRow.cells.Item(10).ToString + textRow.cells.Item(11).ToString + textRow.cells.Item(12).ToString +
-                        textRow.cells.Item(13).ToString + textRow.cells.Item(14).ToString + textRow.cells.Item(15).ToString + textRow.cells.Item(16).ToString +
-                        textRow.cells.Item(17).ToString + textRow.cells.Item(18).ToString + textRow.cells.Item(19).ToString + textRow.cells.Item(20).ToString +
-                        textRow.cells.Item(21).ToString + textRow.cells.Item(22).ToString + textRow.cells.Item(23).ToString + textRow.cells.Item(24).ToString +
-                        textRow.cells.Item(25).ToString + textRow.cells.Item(26).ToString + textRow.cells.Item(27).ToString + textRow.cells.Item(28).ToString +
-                        textRow.cells.Item(29).ToString + textRow.cells.Item(30).ToString + textRow.cells.Item(31).ToString + textRow.cells.Item(32).ToString +
-                        textRow.cells.Item(33).ToString + textRow.cells.Item(34).ToString + textRow.cells.Item(35).ToString = ""))
+                        (textRow.cells(5).ToString + textRow.cells(6).ToString + textRow.cells(7).ToString + textRow.cells(8).ToString +
+                        textRow.cells(9).ToString + textRow.cells(10).ToString + textRow.cells(11).ToString + textRow.cells(12).ToString +
+                        textRow.cells(13).ToString + textRow.cells(14).ToString + textRow.cells(15).ToString + textRow.cells(16).ToString +
+                        textRow.cells(17).ToString + textRow.cells(18).ToString + textRow.cells(19).ToString + textRow.cells(20).ToString +
+                        textRow.cells(21).ToString + textRow.cells(22).ToString + textRow.cells(23).ToString + textRow.cells(24).ToString +
+                        textRow.cells(25).ToString + textRow.cells(26).ToString + textRow.cells(27).ToString + textRow.cells(28).ToString +
+                        textRow.cells(29).ToString + textRow.cells(30).ToString + textRow.cells(31).ToString + textRow.cells(32).ToString +
+                        textRow.cells(33).ToString + textRow.cells(34).ToString + textRow.cells(35).ToString = ""))
 
                     ' isBlankRow is true only for a sheet of exactly one row whose cells 5 to 35
                     ' are all empty. The document is then written with the header fields only and
@@ -106,16 +106,16 @@ StartLine:
                 For Each textRow As TextRow In textRows
                     ' Cells are joined without a separator, so "AB" followed by "C" gives the same
                     ' key as "A" followed by "BC". Such rows count as unchanged.
-                    Securities_Code = StringUtility.nullToEmptyString(textRow.cells.Item(5).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(6).ToString)
-                    SecuritiesCouponGroupInfo = StringUtility.nullToEmptyString(textRow.cells.Item(16).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(17).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(18).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(19).ToString)
-                    Securities_Guarantee = StringUtility.nullToEmptyString(textRow.cells.Item(20).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(21).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(22).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(23).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(24).ToString)
-                    Securities_Underlying = StringUtility.nullToEmptyString(textRow.cells.Item(25).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(26).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(27).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(28).ToString)
+                    Securities_Code = StringUtility.nullToEmptyString(textRow.cells(5).ToString) & StringUtility.nullToEmptyString(textRow.cells(6).ToString)
+                    SecuritiesCouponGroupInfo = StringUtility.nullToEmptyString(textRow.cells(16).ToString) & StringUtility.nullToEmptyString(textRow.cells(17).ToString) & StringUtility.nullToEmptyString(textRow.cells(18).ToString) & StringUtility.nullToEmptyString(textRow.cells(19).ToString)
+                    Securities_Guarantee = StringUtility.nullToEmptyString(textRow.cells(20).ToString) & StringUtility.nullToEmptyString(textRow.cells(21).ToString) & StringUtility.nullToEmptyString(textRow.cells(22).ToString) & StringUtility.nullToEmptyString(textRow.cells(23).ToString) & StringUtility.nullToEmptyString(textRow.cells(24).ToString)
+                    Securities_Underlying = StringUtility.nullToEmptyString(textRow.cells(25).ToString) & StringUtility.nullToEmptyString(textRow.cells(26).ToString) & StringUtility.nullToEmptyString(textRow.cells(27).ToString) & StringUtility.nullToEmptyString(textRow.cells(28).ToString)
                     ' The type key covers every security-level cell, 7 to 15 and 29 to 34. A
                     ' change in any of them, the description included, starts a new content group.
                     Securities_Type =
-                        StringUtility.nullToEmptyString(textRow.cells.Item(7).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(8).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(9).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(10).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(11).ToString) &
-                        StringUtility.nullToEmptyString(textRow.cells.Item(12).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(13).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(14).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(15).ToString) &
-                        StringUtility.nullToEmptyString(textRow.cells.Item(29).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(30).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(31).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(32).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(33).ToString) & StringUtility.nullToEmptyString(textRow.cells.Item(34).ToString)
+                        StringUtility.nullToEmptyString(textRow.cells(7).ToString) & StringUtility.nullToEmptyString(textRow.cells(8).ToString) & StringUtility.nullToEmptyString(textRow.cells(9).ToString) & StringUtility.nullToEmptyString(textRow.cells(10).ToString) & StringUtility.nullToEmptyString(textRow.cells(11).ToString) &
+                        StringUtility.nullToEmptyString(textRow.cells(12).ToString) & StringUtility.nullToEmptyString(textRow.cells(13).ToString) & StringUtility.nullToEmptyString(textRow.cells(14).ToString) & StringUtility.nullToEmptyString(textRow.cells(15).ToString) &
+                        StringUtility.nullToEmptyString(textRow.cells(29).ToString) & StringUtility.nullToEmptyString(textRow.cells(30).ToString) & StringUtility.nullToEmptyString(textRow.cells(31).ToString) & StringUtility.nullToEmptyString(textRow.cells(32).ToString) & StringUtility.nullToEmptyString(textRow.cells(33).ToString) & StringUtility.nullToEmptyString(textRow.cells(34).ToString)
 
                     ' This branch runs for the first row because the previous keys start empty. It
                     ' also runs for any row that follows one whose cells 5 to 34 were all empty,
@@ -127,31 +127,31 @@ StartLine:
 
                             DF_DSRContentRecordGroupSecuritiesIdentificationGroupDetails(SecuritiesIdentificationCount) = New ClsDSR.DF_DSRContentRecordGroupSecuritiesIdentificationGroupDetails()
                             With DF_DSRContentRecordGroupSecuritiesIdentificationGroupDetails(SecuritiesIdentificationCount)
-                                .SecuritiesCode = StringUtility.nullToEmptyString(textRow.cells.Item(5).ToString)
-                                .SecuritiesIdentificationType = StringUtility.nullToEmptyString(textRow.cells.Item(6).ToString)
+                                .SecuritiesCode = StringUtility.nullToEmptyString(textRow.cells(5).ToString)
+                                .SecuritiesIdentificationType = StringUtility.nullToEmptyString(textRow.cells(6).ToString)
                                 ' LineNo on each entry comes from cell 35 of the row that created
                                 ' that entry.
-                                .LineNo = StringUtility.nullToEmptyString(textRow.cells.Item(35).ToString)
+                                .LineNo = StringUtility.nullToEmptyString(textRow.cells(35).ToString)
                             End With
                             .SecuritiesIdentificationGroupInfo = DF_DSRContentRecordGroupSecuritiesIdentificationGroupDetails
 
-                            .FinancialMarketInstrumentType = StringUtility.nullToEmptyString(textRow.cells.Item(7).ToString)
-                            .DebtSecuritiesName = StringUtility.nullToEmptyString(textRow.cells.Item(8).ToString)
-                            .IssuerId = StringUtility.nullToEmptyString(textRow.cells.Item(9).ToString)
-                            .IssuerUniqueIdType = StringUtility.nullToEmptyString(textRow.cells.Item(10).ToString)
-                            .CurrencyId = StringUtility.nullToEmptyString(textRow.cells.Item(11).ToString)
-                            .CountryIdOfRegistration = StringUtility.nullToEmptyString(textRow.cells.Item(12).ToString)
-                            .IssueDate = StringUtility.nullToEmptyString(textRow.cells.Item(13).ToString)
-                            .PerpetualBondFlag = StringUtility.nullToEmptyString(textRow.cells.Item(14).ToString)
-                            .MaturityDate = StringUtility.nullToEmptyString(textRow.cells.Item(15).ToString)
+                            .FinancialMarketInstrumentType = StringUtility.nullToEmptyString(textRow.cells(7).ToString)
+                            .DebtSecuritiesName = StringUtility.nullToEmptyString(textRow.cells(8).ToString)
+                            .IssuerId = StringUtility.nullToEmptyString(textRow.cells(9).ToString)
+                            .IssuerUniqueIdType = StringUtility.nullToEmptyString(textRow.cells(10).ToString)
+                            .CurrencyId = StringUtility.nullToEmptyString(textRow.cells(11).ToString)
+                            .CountryIdOfRegistration = StringUtility.nullToEmptyString(textRow.cells(12).ToString)
+                            .IssueDate = StringUtility.nullToEmptyString(textRow.cells(13).ToString)
+                            .PerpetualBondFlag = StringUtility.nullToEmptyString(textRow.cells(14).ToString)
+                            .MaturityDate = StringUtility.nullToEmptyString(textRow.cells(15).ToString)
 
                             DF_DSRContentRecordGroupSecuritiesCouponGroupDetails(CouponRateCount) = New ClsDSR.DF_DSRContentRecordGroupSecuritiesCouponGroupDetails()
                             With DF_DSRContentRecordGroupSecuritiesCouponGroupDetails(CouponRateCount)
-                                .CouponRateType = StringUtility.nullToEmptyString(textRow.cells.Item(16).ToString)
-                                .CouponCurrencyId = StringUtility.nullToEmptyString(textRow.cells.Item(17).ToString)
-                                .CouponRate = StringUtility.nullToEmptyString(textRow.cells.Item(18).ToString)
-                                .CouponRateMargin = StringUtility.nullToEmptyString(textRow.cells.Item(19).ToString)
-                                .LineNo = StringUtility.nullToEmptyString(textRow.cells.Item(35).ToString)
+                                .CouponRateType = StringUtility.nullToEmptyString(textRow.cells(16).ToString)
+                                .CouponCurrencyId = StringUtility.nullToEmptyString(textRow.cells(17).ToString)
+                                .CouponRate = StringUtility.nullToEmptyString(textRow.cells(18).ToString)
+                                .CouponRateMargin = StringUtility.nullToEmptyString(textRow.cells(19).ToString)
+                                .LineNo = StringUtility.nullToEmptyString(textRow.cells(35).ToString)
                             End With
                             ' A new group always gets a coupon entry, even when cells 16 to 19 are
                             ' empty. Guarantee and underlying entries are added only when their
@@ -161,12 +161,12 @@ StartLine:
                             If Securities_Guarantee <> "" Then
                                 DF_DSRContentRecordGroupSecuritiesGuaranteeGroupDetails(GuaranteeRateCount) = New ClsDSR.DF_DSRContentRecordGroupSecuritiesGuaranteeGroupDetails()
                                 With DF_DSRContentRecordGroupSecuritiesGuaranteeGroupDetails(GuaranteeRateCount)
-                                    .GuarantorName = StringUtility.nullToEmptyString(textRow.cells.Item(20).ToString)
-                                    .GuarantorCountryId = StringUtility.nullToEmptyString(textRow.cells.Item(21).ToString)
-                                    .BusinessSectorOfGuarantor = StringUtility.nullToEmptyString(textRow.cells.Item(22).ToString)
-                                    .GuaranteeCurrencyId = StringUtility.nullToEmptyString(textRow.cells.Item(23).ToString)
-                                    .GuaranteeAmount = StringUtility.nullToEmptyString(textRow.cells.Item(24).ToString)
-                                    .LineNo = StringUtility.nullToEmptyString(textRow.cells.Item(35).ToString)
+                                    .GuarantorName = StringUtility.nullToEmptyString(textRow.cells(20).ToString)
+                                    .GuarantorCountryId = StringUtility.nullToEmptyString(textRow.cells(21).ToString)
+                                    .BusinessSectorOfGuarantor = StringUtility.nullToEmptyString(textRow.cells(22).ToString)
+                                    .GuaranteeCurrencyId = StringUtility.nullToEmptyString(textRow.cells(23).ToString)
+                                    .GuaranteeAmount = StringUtility.nullToEmptyString(textRow.cells(24).ToString)
+                                    .LineNo = StringUtility.nullToEmptyString(textRow.cells(35).ToString)
                                 End With
                                 .SecuritiesGuaranteeGroupInfo = DF_DSRContentRecordGroupSecuritiesGuaranteeGroupDetails
                             End If
@@ -174,21 +174,21 @@ StartLine:
                             If Securities_Underlying <> "" Then
                                 DF_DSRContentRecordGroupSecuritiesUnderlyingGroupDetails(UnderlyingRateCount) = New ClsDSR.DF_DSRContentRecordGroupSecuritiesUnderlyingGroupDetails()
                                 With DF_DSRContentRecordGroupSecuritiesUnderlyingGroupDetails(UnderlyingRateCount)
-                                    .UnderlyingType = StringUtility.nullToEmptyString(textRow.cells.Item(25).ToString)
-                                    .UnderlyingName = StringUtility.nullToEmptyString(textRow.cells.Item(26).ToString)
-                                    .UnderlyingOwnerName = StringUtility.nullToEmptyString(textRow.cells.Item(27).ToString)
-                                    .UnderlyingCountryId = StringUtility.nullToEmptyString(textRow.cells.Item(28).ToString)
-                                    .LineNo = StringUtility.nullToEmptyString(textRow.cells.Item(35).ToString)
+                                    .UnderlyingType = StringUtility.nullToEmptyString(textRow.cells(25).ToString)
+                                    .UnderlyingName = StringUtility.nullToEmptyString(textRow.cells(26).ToString)
+                                    .UnderlyingOwnerName = StringUtility.nullToEmptyString(textRow.cells(27).ToString)
+                                    .UnderlyingCountryId = StringUtility.nullToEmptyString(textRow.cells(28).ToString)
+                                    .LineNo = StringUtility.nullToEmptyString(textRow.cells(35).ToString)
                                 End With
                                 .SecuritiesUnderlyingGroupInfo = DF_DSRContentRecordGroupSecuritiesUnderlyingGroupDetails
                             End If
 
-                            .ConvertibleBondFlag = StringUtility.nullToEmptyString(textRow.cells.Item(29).ToString)
-                            .StructuredBondFlag = StringUtility.nullToEmptyString(textRow.cells.Item(30).ToString)
-                            .SecuritizationBondFlag = StringUtility.nullToEmptyString(textRow.cells.Item(31).ToString)
-                            .Description = StringUtility.nullToEmptyString(textRow.cells.Item(32).ToString)
-                            .PreviousSecuritiesCode = StringUtility.nullToEmptyString(textRow.cells.Item(33).ToString)
-                            .PreviousSecuritiesIdentificationType = StringUtility.nullToEmptyString(textRow.cells.Item(34).ToString)
+                            .ConvertibleBondFlag = StringUtility.nullToEmptyString(textRow.cells(29).ToString)
+                            .StructuredBondFlag = StringUtility.nullToEmptyString(textRow.cells(30).ToString)
+                            .SecuritizationBondFlag = StringUtility.nullToEmptyString(textRow.cells(31).ToString)
+                            .Description = StringUtility.nullToEmptyString(textRow.cells(32).ToString)
+                            .PreviousSecuritiesCode = StringUtility.nullToEmptyString(textRow.cells(33).ToString)
+                            .PreviousSecuritiesIdentificationType = StringUtility.nullToEmptyString(textRow.cells(34).ToString)
 
 
                         End With
@@ -207,30 +207,30 @@ StartLine:
                             DF_DSRContentRecordGroupSecuritiesIdentificationGroupDetails = New ClsDSR.DF_DSRContentRecordGroupSecuritiesIdentificationGroupDetails(SecuritiesCount) {}
                             DF_DSRContentRecordGroupSecuritiesIdentificationGroupDetails(SecuritiesIdentificationCount) = New ClsDSR.DF_DSRContentRecordGroupSecuritiesIdentificationGroupDetails()
                             With DF_DSRContentRecordGroupSecuritiesIdentificationGroupDetails(SecuritiesIdentificationCount)
-                                .SecuritiesCode = StringUtility.nullToEmptyString(textRow.cells.Item(5).ToString)
-                                .SecuritiesIdentificationType = StringUtility.nullToEmptyString(textRow.cells.Item(6).ToString)
-                                .LineNo = StringUtility.nullToEmptyString(textRow.cells.Item(35).ToString)
+                                .SecuritiesCode = StringUtility.nullToEmptyString(textRow.cells(5).ToString)
+                                .SecuritiesIdentificationType = StringUtility.nullToEmptyString(textRow.cells(6).ToString)
+                                .LineNo = StringUtility.nullToEmptyString(textRow.cells(35).ToString)
                             End With
                             .SecuritiesIdentificationGroupInfo = DF_DSRContentRecordGroupSecuritiesIdentificationGroupDetails
 
-                            .FinancialMarketInstrumentType = StringUtility.nullToEmptyString(textRow.cells.Item(7).ToString)
-                            .DebtSecuritiesName = StringUtility.nullToEmptyString(textRow.cells.Item(8).ToString)
-                            .IssuerId = StringUtility.nullToEmptyString(textRow.cells.Item(9).ToString)
-                            .IssuerUniqueIdType = StringUtility.nullToEmptyString(textRow.cells.Item(10).ToString)
-                            .CurrencyId = StringUtility.nullToEmptyString(textRow.cells.Item(11).ToString)
-                            .CountryIdOfRegistration = StringUtility.nullToEmptyString(textRow.cells.Item(12).ToString)
-                            .IssueDate = StringUtility.nullToEmptyString(textRow.cells.Item(13).ToString)
-                            .PerpetualBondFlag = StringUtility.nullToEmptyString(textRow.cells.Item(14).ToString)
-                            .MaturityDate = StringUtility.nullToEmptyString(textRow.cells.Item(15).ToString)
+                            .FinancialMarketInstrumentType = StringUtility.nullToEmptyString(textRow.cells(7).ToString)
+                            .DebtSecuritiesName = StringUtility.nullToEmptyString(textRow.cells(8).ToString)
+                            .IssuerId = StringUtility.nullToEmptyString(textRow.cells(9).ToString)
+                            .IssuerUniqueIdType = StringUtility.nullToEmptyString(textRow.cells(10).ToString)
+                            .CurrencyId = StringUtility.nullToEmptyString(textRow.cells(11).ToString)
+                            .CountryIdOfRegistration = StringUtility.nullToEmptyString(textRow.cells(12).ToString)
+                            .IssueDate = StringUtility.nullToEmptyString(textRow.cells(13).ToString)
+                            .PerpetualBondFlag = StringUtility.nullToEmptyString(textRow.cells(14).ToString)
+                            .MaturityDate = StringUtility.nullToEmptyString(textRow.cells(15).ToString)
 
                             DF_DSRContentRecordGroupSecuritiesCouponGroupDetails = New ClsDSR.DF_DSRContentRecordGroupSecuritiesCouponGroupDetails(SecuritiesCount) {}
                             DF_DSRContentRecordGroupSecuritiesCouponGroupDetails(CouponRateCount) = New ClsDSR.DF_DSRContentRecordGroupSecuritiesCouponGroupDetails()
                             With DF_DSRContentRecordGroupSecuritiesCouponGroupDetails(CouponRateCount)
-                                .CouponRateType = StringUtility.nullToEmptyString(textRow.cells.Item(16).ToString)
-                                .CouponCurrencyId = StringUtility.nullToEmptyString(textRow.cells.Item(17).ToString)
-                                .CouponRate = StringUtility.nullToEmptyString(textRow.cells.Item(18).ToString)
-                                .CouponRateMargin = StringUtility.nullToEmptyString(textRow.cells.Item(19).ToString)
-                                .LineNo = StringUtility.nullToEmptyString(textRow.cells.Item(35).ToString)
+                                .CouponRateType = StringUtility.nullToEmptyString(textRow.cells(16).ToString)
+                                .CouponCurrencyId = StringUtility.nullToEmptyString(textRow.cells(17).ToString)
+                                .CouponRate = StringUtility.nullToEmptyString(textRow.cells(18).ToString)
+                                .CouponRateMargin = StringUtility.nullToEmptyString(textRow.cells(19).ToString)
+                                .LineNo = StringUtility.nullToEmptyString(textRow.cells(35).ToString)
                             End With
                             .SecuritiesCouponGroupInfo = DF_DSRContentRecordGroupSecuritiesCouponGroupDetails
 
@@ -241,12 +241,12 @@ StartLine:
                             If Securities_Guarantee <> "" Then
                                 DF_DSRContentRecordGroupSecuritiesGuaranteeGroupDetails(GuaranteeRateCount) = New ClsDSR.DF_DSRContentRecordGroupSecuritiesGuaranteeGroupDetails()
                                 With DF_DSRContentRecordGroupSecuritiesGuaranteeGroupDetails(GuaranteeRateCount)
-                                    .GuarantorName = StringUtility.nullToEmptyString(textRow.cells.Item(20).ToString)
-                                    .GuarantorCountryId = StringUtility.nullToEmptyString(textRow.cells.Item(21).ToString)
-                                    .BusinessSectorOfGuarantor = StringUtility.nullToEmptyString(textRow.cells.Item(22).ToString)
-                                    .GuaranteeCurrencyId = StringUtility.nullToEmptyString(textRow.cells.Item(23).ToString)
-                                    .GuaranteeAmount = StringUtility.nullToEmptyString(textRow.cells.Item(24).ToString)
-                                    .LineNo = StringUtility.nullToEmptyString(textRow.cells.Item(35).ToString)
+                                    .GuarantorName = StringUtility.nullToEmptyString(textRow.cells(20).ToString)
+                                    .GuarantorCountryId = StringUtility.nullToEmptyString(textRow.cells(21).ToString)
+                                    .BusinessSectorOfGuarantor = StringUtility.nullToEmptyString(textRow.cells(22).ToString)
+                                    .GuaranteeCurrencyId = StringUtility.nullToEmptyString(textRow.cells(23).ToString)
+                                    .GuaranteeAmount = StringUtility.nullToEmptyString(textRow.cells(24).ToString)
+                                    .LineNo = StringUtility.nullToEmptyString(textRow.cells(35).ToString)
                                 End With
                                 .SecuritiesGuaranteeGroupInfo = DF_DSRContentRecordGroupSecuritiesGuaranteeGroupDetails
                             End If
@@ -255,21 +255,21 @@ StartLine:
                             If Securities_Underlying <> "" Then
                                 DF_DSRContentRecordGroupSecuritiesUnderlyingGroupDetails(UnderlyingRateCount) = New ClsDSR.DF_DSRContentRecordGroupSecuritiesUnderlyingGroupDetails()
                                 With DF_DSRContentRecordGroupSecuritiesUnderlyingGroupDetails(UnderlyingRateCount)
-                                    .UnderlyingType = StringUtility.nullToEmptyString(textRow.cells.Item(25).ToString)
-                                    .UnderlyingName = StringUtility.nullToEmptyString(textRow.cells.Item(26).ToString)
-                                    .UnderlyingOwnerName = StringUtility.nullToEmptyString(textRow.cells.Item(27).ToString)
-                                    .UnderlyingCountryId = StringUtility.nullToEmptyString(textRow.cells.Item(28).ToString)
-                                    .LineNo = StringUtility.nullToEmptyString(textRow.cells.Item(35).ToString)
+                                    .UnderlyingType = StringUtility.nullToEmptyString(textRow.cells(25).ToString)
+                                    .UnderlyingName = StringUtility.nullToEmptyString(textRow.cells(26).ToString)
+                                    .UnderlyingOwnerName = StringUtility.nullToEmptyString(textRow.cells(27).ToString)
+                                    .UnderlyingCountryId = StringUtility.nullToEmptyString(textRow.cells(28).ToString)
+                                    .LineNo = StringUtility.nullToEmptyString(textRow.cells(35).ToString)
                                 End With
                                 .SecuritiesUnderlyingGroupInfo = DF_DSRContentRecordGroupSecuritiesUnderlyingGroupDetails
                             End If
 
-                            .ConvertibleBondFlag = StringUtility.nullToEmptyString(textRow.cells.Item(29).ToString)
-                            .StructuredBondFlag = StringUtility.nullToEmptyString(textRow.cells.Item(30).ToString)
-                            .SecuritizationBondFlag = StringUtility.nullToEmptyString(textRow.cells.Item(31).ToString)
-                            .Description = StringUtility.nullToEmptyString(textRow.cells.Item(32).ToString)
-                            .PreviousSecuritiesCode = StringUtility.nullToEmptyString(textRow.cells.Item(33).ToString)
-                            .PreviousSecuritiesIdentificationType = StringUtility.nullToEmptyString(textRow.cells.Item(34).ToString)
+                            .ConvertibleBondFlag = StringUtility.nullToEmptyString(textRow.cells(29).ToString)
+                            .StructuredBondFlag = StringUtility.nullToEmptyString(textRow.cells(30).ToString)
+                            .SecuritizationBondFlag = StringUtility.nullToEmptyString(textRow.cells(31).ToString)
+                            .Description = StringUtility.nullToEmptyString(textRow.cells(32).ToString)
+                            .PreviousSecuritiesCode = StringUtility.nullToEmptyString(textRow.cells(33).ToString)
+                            .PreviousSecuritiesIdentificationType = StringUtility.nullToEmptyString(textRow.cells(34).ToString)
 
                         End With
                     Else
@@ -281,9 +281,9 @@ StartLine:
                             With DF_DSRContentRecordGroup(DSRContentCount)
                                 DF_DSRContentRecordGroupSecuritiesIdentificationGroupDetails(SecuritiesIdentificationCount) = New ClsDSR.DF_DSRContentRecordGroupSecuritiesIdentificationGroupDetails()
                                 With DF_DSRContentRecordGroupSecuritiesIdentificationGroupDetails(SecuritiesIdentificationCount)
-                                    .SecuritiesCode = StringUtility.nullToEmptyString(textRow.cells.Item(5).ToString)
-                                    .SecuritiesIdentificationType = StringUtility.nullToEmptyString(textRow.cells.Item(6).ToString)
-                                    .LineNo = StringUtility.nullToEmptyString(textRow.cells.Item(35).ToString)
+                                    .SecuritiesCode = StringUtility.nullToEmptyString(textRow.cells(5).ToString)
+                                    .SecuritiesIdentificationType = StringUtility.nullToEmptyString(textRow.cells(6).ToString)
+                                    .LineNo = StringUtility.nullToEmptyString(textRow.cells(35).ToString)
                                 End With
                                 .SecuritiesIdentificationGroupInfo = DF_DSRContentRecordGroupSecuritiesIdentificationGroupDetails
                             End With
@@ -298,11 +298,11 @@ StartLine:
                             With DF_DSRContentRecordGroup(DSRContentCount)
                                 DF_DSRContentRecordGroupSecuritiesCouponGroupDetails(CouponRateCount) = New ClsDSR.DF_DSRContentRecordGroupSecuritiesCouponGroupDetails()
                                 With DF_DSRContentRecordGroupSecuritiesCouponGroupDetails(CouponRateCount)
-                                    .CouponRateType = StringUtility.nullToEmptyString(textRow.cells.Item(16).ToString)
-                                    .CouponCurrencyId = StringUtility.nullToEmptyString(textRow.cells.Item(17).ToString)
-                                    .CouponRate = StringUtility.nullToEmptyString(textRow.cells.Item(18).ToString)
-                                    .CouponRateMargin = StringUtility.nullToEmptyString(textRow.cells.Item(19).ToString)
-                                    .LineNo = StringUtility.nullToEmptyString(textRow.cells.Item(35).ToString)
+                                    .CouponRateType = StringUtility.nullToEmptyString(textRow.cells(16).ToString)
+                                    .CouponCurrencyId = StringUtility.nullToEmptyString(textRow.cells(17).ToString)
+                                    .CouponRate = StringUtility.nullToEmptyString(textRow.cells(18).ToString)
+                                    .CouponRateMargin = StringUtility.nullToEmptyString(textRow.cells(19).ToString)
+                                    .LineNo = StringUtility.nullToEmptyString(textRow.cells(35).ToString)
                                 End With
                                 .SecuritiesCouponGroupInfo = DF_DSRContentRecordGroupSecuritiesCouponGroupDetails
                             End With
@@ -321,12 +321,12 @@ StartLine:
 
                                     DF_DSRContentRecordGroupSecuritiesGuaranteeGroupDetails(GuaranteeRateCount) = New ClsDSR.DF_DSRContentRecordGroupSecuritiesGuaranteeGroupDetails()
                                     With DF_DSRContentRecordGroupSecuritiesGuaranteeGroupDetails(GuaranteeRateCount)
-                                        .GuarantorName = StringUtility.nullToEmptyString(textRow.cells.Item(20).ToString)
-                                        .GuarantorCountryId = StringUtility.nullToEmptyString(textRow.cells.Item(21).ToString)
-                                        .BusinessSectorOfGuarantor = StringUtility.nullToEmptyString(textRow.cells.Item(22).ToString)
-                                        .GuaranteeCurrencyId = StringUtility.nullToEmptyString(textRow.cells.Item(23).ToString)
-                                        .GuaranteeAmount = StringUtility.nullToEmptyString(textRow.cells.Item(24).ToString)
-                                        .LineNo = StringUtility.nullToEmptyString(textRow.cells.Item(35).ToString)
+                                        .GuarantorName = StringUtility.nullToEmptyString(textRow.cells(20).ToString)
+                                        .GuarantorCountryId = StringUtility.nullToEmptyString(textRow.cells(21).ToString)
+                                        .BusinessSectorOfGuarantor = StringUtility.nullToEmptyString(textRow.cells(22).ToString)
+                                        .GuaranteeCurrencyId = StringUtility.nullToEmptyString(textRow.cells(23).ToString)
+                                        .GuaranteeAmount = StringUtility.nullToEmptyString(textRow.cells(24).ToString)
+                                        .LineNo = StringUtility.nullToEmptyString(textRow.cells(35).ToString)
                                     End With
                                     .SecuritiesGuaranteeGroupInfo = DF_DSRContentRecordGroupSecuritiesGuaranteeGroupDetails
 
@@ -347,11 +347,11 @@ StartLine:
 
                                     DF_DSRContentRecordGroupSecuritiesUnderlyingGroupDetails(UnderlyingRateCount) = New ClsDSR.DF_DSRContentRecordGroupSecuritiesUnderlyingGroupDetails()
                                     With DF_DSRContentRecordGroupSecuritiesUnderlyingGroupDetails(UnderlyingRateCount)
-                                        .UnderlyingType = StringUtility.nullToEmptyString(textRow.cells.Item(25).ToString)
-                                        .UnderlyingName = StringUtility.nullToEmptyString(textRow.cells.Item(26).ToString)
-                                        .UnderlyingOwnerName = StringUtility.nullToEmptyString(textRow.cells.Item(27).ToString)
-                                        .UnderlyingCountryId = StringUtility.nullToEmptyString(textRow.cells.Item(28).ToString)
-                                        .LineNo = StringUtility.nullToEmptyString(textRow.cells.Item(35).ToString)
+                                        .UnderlyingType = StringUtility.nullToEmptyString(textRow.cells(25).ToString)
+                                        .UnderlyingName = StringUtility.nullToEmptyString(textRow.cells(26).ToString)
+                                        .UnderlyingOwnerName = StringUtility.nullToEmptyString(textRow.cells(27).ToString)
+                                        .UnderlyingCountryId = StringUtility.nullToEmptyString(textRow.cells(28).ToString)
+                                        .LineNo = StringUtility.nullToEmptyString(textRow.cells(35).ToString)
                                     End With
                                     .SecuritiesUnderlyingGroupInfo = DF_DSRContentRecordGroupSecuritiesUnderlyingGroupDetails
 

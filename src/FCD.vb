@@ -1,4 +1,5 @@
 Imports System.Windows.Forms
+Imports BelviRex.SystemConstant
 Imports System.Collections.Generic
 Imports System.IO
 Imports System.Text

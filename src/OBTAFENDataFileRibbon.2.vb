@@ -2,7 +2,7 @@ Imports Microsoft.Office.Interop.Excel
 
 Partial Public Class OBTAFENDataFileRibbon
 
-    Public Sub OBTAFENDataFileRibbon_Load(ByVal sender As Object, ByVal e As Microsoft.Office.Tools.Ribbon.RibbonUIEventArgs)
+    Public Sub OBTAFENDataFileRibbon_Load(ByVal sender As Object, ByVal e As Microsoft.Office.Tools.Ribbon.RibbonUIEventArgs) Handles MyBase.Load
         Try
             btnShowHide.Label = "Document Action " & vbNewLine & "(Hide)"
             Globals.ThisWorkbook.Application.DisplayDocumentActionTaskPane = False
@@ -84,7 +84,7 @@ Partial Public Class OBTAFENDataFileRibbon
         End Try
     End Sub
 
-    Private Sub btnUpdateSchema_Click(ByVal sender As Object, ByVal e As Microsoft.Office.Tools.Ribbon.RibbonControlEventArgs)
+    Private Sub btnUpdateSchema_Click(ByVal sender As Object, ByVal e As Microsoft.Office.Tools.Ribbon.RibbonControlEventArgs) Handles btnUpdateSchema.Click
         Try
             Dim updateForm As fmUpdateSchema = New fmUpdateSchema(True)
             Try

@@ -12,7 +12,7 @@ Partial Public Class OBTAFENDataFileRibbon
     ''' the flow has to be made in every block. Results are written to the first control of the
     ''' workbook's actions pane.
     ''' </summary>
-    Private Sub btnValidation_Click(sender As Object, e As RibbonControlEventArgs)
+    Private Sub btnValidation_Click(sender As Object, e As RibbonControlEventArgs) Handles btnValidation.Click
         Try
             ' This is the application's active workbook, which is not always the workbook that
             ' owns this ribbon. It is Nothing when no workbook window is active, and then the

@@ -1,4 +1,5 @@
 Imports System.Windows.Forms
+Imports BelviRex.WorkbookContentManager
 
 Partial Public Class OBTAFENDataFileRibbon
 
@@ -37,7 +38,7 @@ Partial Public Class OBTAFENDataFileRibbon
 
     End Sub
 
-    Private Sub btnSave_Click(ByVal sender As System.Object, ByVal e As Microsoft.Office.Tools.Ribbon.RibbonControlEventArgs)
+    Private Sub btnSave_Click(ByVal sender As System.Object, ByVal e As Microsoft.Office.Tools.Ribbon.RibbonControlEventArgs) Handles btnSaveDraft.Click
 
         Dim resultMsg As String = ""
         Dim saveFile As New SaveFileDialog

@@ -14,7 +14,7 @@ Public Class StringUtility
     ''' Pads pMessage with spaces to exactly pCount characters. A negative pPosition left-aligns it,
     ''' zero centres it and a positive value right-aligns it.
     ''' </summary>
-    Public Shared Function MergeString(ByVal pMessage As String, ByVal pCount As Integer, ByVal pPosition As Integer) As String
+    Public Shared Function MergeString(ByVal pMessage As String, ByVal pCount As Integer, Optional ByVal pPosition As Integer = 0) As String
         Dim MasterString As String = ""
         Dim RetString As String = ""
         Dim i As Integer = 0

@@ -8,6 +8,19 @@ Partial Public NotInheritable Class ThisWorkbook
     Friend WithEvents ThisApplication As Global.Microsoft.Office.Interop.Excel.Application
 
     <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+     Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never)> _
+    Public Sub New(ByVal factory As Global.Microsoft.Office.Tools.Excel.Factory, ByVal serviceProvider As Global.System.IServiceProvider)
+        MyBase.New(factory, serviceProvider, "ThisWorkbook", "ThisWorkbook")
+        Globals.Factory = factory
+    End Sub
+
+    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+     Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never)> _
+    Protected Overrides Function CreateRibbonObjects() As Global.Microsoft.Office.Tools.Ribbon.IRibbonExtension()
+        Return New Global.Microsoft.Office.Tools.Ribbon.IRibbonExtension() {New OBTAFENDataFileRibbon()}
+    End Function
+
+    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
      Global.System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Tools.Office.ProgrammingModel.dll", "10.0.0.0"), _
      Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never)> _
     Protected Overrides Sub Initialize()
@@ -122,4 +135,58 @@ Partial Public NotInheritable Class ThisWorkbook
         MyBase.OnShutdown()
     End Sub
 
+End Class
+
+<Global.System.Diagnostics.DebuggerNonUserCodeAttribute()> _
+Partial Friend NotInheritable Class Globals
+
+    Private Shared _ThisWorkbook As ThisWorkbook
+
+    Private Shared _factory As Global.Microsoft.Office.Tools.Excel.Factory
+
+    Private Shared _ThisRibbonCollection As ThisRibbonCollection
+
+    Private Sub New()
+        MyBase.New()
+    End Sub
+
+    Friend Shared Property ThisWorkbook() As ThisWorkbook
+        Get
+            Return _ThisWorkbook
+        End Get
+        Set(ByVal value As ThisWorkbook)
+            _ThisWorkbook = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' A new factory comes with a new workbook, so the ribbons are looked up again through it.
+    ''' </summary>
+    Friend Shared Property Factory() As Global.Microsoft.Office.Tools.Excel.Factory
+        Get
+            Return _factory
+        End Get
+        Set(ByVal value As Global.Microsoft.Office.Tools.Excel.Factory)
+            _factory = value
+            _ThisRibbonCollection = Nothing
+        End Set
+    End Property
+
+    Friend Shared ReadOnly Property Ribbons() As ThisRibbonCollection
+        Get
+            If (_ThisRibbonCollection Is Nothing) Then
+                _ThisRibbonCollection = New ThisRibbonCollection(_factory.GetRibbonFactory())
+            End If
+            Return _ThisRibbonCollection
+        End Get
+    End Property
+End Class
+
+<Global.System.Diagnostics.DebuggerNonUserCodeAttribute()> _
+Partial Friend NotInheritable Class ThisRibbonCollection
+    Inherits Global.Microsoft.Office.Tools.Ribbon.RibbonCollectionBase
+
+    Friend Sub New(ByVal factory As Global.Microsoft.Office.Tools.Ribbon.RibbonFactory)
+        MyBase.New(factory)
+    End Sub
 End Class

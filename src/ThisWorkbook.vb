@@ -7,6 +7,25 @@ Imports System.Windows.Forms
 Partial Public Class ThisWorkbook
 
     ''' <summary>
+    ''' True while a template is being laid out; sheet events are then ignored.
+    ''' </summary>
+    Public isDraft As Boolean
+    ''' <summary>
+    ''' The sheet being tracked, and "Df" plus its name.
+    ''' </summary>
+    Public tempSheetName As String
+    Public tempDataFileName As String
+    ''' <summary>
+    ''' The template a Data File Template button asked for, and its schema name.
+    ''' </summary>
+    Public currentSheetName As String
+    Public currentDataFileName As String
+    ''' <summary>
+    ''' The row of the column headings; data starts on the row below.
+    ''' </summary>
+    Public contentHeaderRow As Integer = 7
+
+    ''' <summary>
     ''' Ribbon activation failures are swallowed, so switching to this workbook never shows an
     ''' error.
     ''' </summary>

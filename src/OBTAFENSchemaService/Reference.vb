@@ -317,4 +317,16 @@ Namespace OBTAFENSchemaService
         End Property
     End Class
     
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.0.30319.18408")>  _
+    Public Delegate Sub DownLoadXmlSchemaCompletedEventHandler(ByVal sender As Object, ByVal e As DownLoadXmlSchemaCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.0.30319.18408")>  _
+    Public Delegate Sub GetXmlSchemaVersionCompletedEventHandler(ByVal sender As Object, ByVal e As GetXmlSchemaVersionCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.0.30319.18408")>  _
+    Public Delegate Sub DownLoadFITextCompletedEventHandler(ByVal sender As Object, ByVal e As DownLoadFITextCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.0.30319.18408")>  _
+    Public Delegate Sub DS_SchemaVersionCompletedEventHandler(ByVal sender As Object, ByVal e As DS_SchemaVersionCompletedEventArgs)
+    
 End Namespace
