@@ -35,7 +35,7 @@ Namespace ExcelHost
 
         Public ReadOnly Property ActionsPane As Microsoft.Office.Tools.ActionsPane
             Get
-                Return HostItem.GetType().GetField("ActionsPane", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(HostItem)
+                Return Factory.ActionsPane
             End Get
         End Property
 

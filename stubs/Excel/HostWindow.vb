@@ -24,7 +24,7 @@ Namespace ExcelHost
         Public Sub New(host As Host)
             _host = host
             Text = "Excel stand-in - " & host.Workbook.Name
-            Size = New Size(1400, 850)
+            WindowState = FormWindowState.Maximized
 
             _grid.Dock = DockStyle.Fill
             _grid.VirtualMode = True
@@ -68,13 +68,14 @@ Namespace ExcelHost
             For Each ribbonTab In _host.Ribbons.SelectMany(Function(r) r.Tabs)
                 strip.Controls.Add(New Label With {.Text = ribbonTab.Label, .AutoSize = True, .Font = New Font(Font, FontStyle.Bold)})
                 For Each group In ribbonTab.Groups
-                    Dim box As New GroupBox With {.Text = group.Label, .AutoSize = True, .Height = 135}
+                    Dim box As New GroupBox With {.Text = group.Label, .Height = 135}
                     Dim items As New FlowLayoutPanel With {.Dock = DockStyle.Fill, .AutoSize = True, .FlowDirection = FlowDirection.LeftToRight, .WrapContents = TypeOf group.Items.FirstOrDefault() Is RibbonLabel}
                     If items.WrapContents Then items.FlowDirection = FlowDirection.TopDown
                     For Each item In group.Items
                         items.Controls.Add(BuildItem(item))
                     Next
                     box.Controls.Add(items)
+                    box.Width = Math.Max(90, items.PreferredSize.Width + 12)
                     strip.Controls.Add(box)
                 Next
             Next
@@ -85,7 +86,7 @@ Namespace ExcelHost
             Dim view As Control
             Dim button = TryCast(item, RibbonButton)
             If button IsNot Nothing Then
-                view = New Button With {.Width = 82, .Height = 100, .Name = item.Name}
+                view = New Button With {.Width = 64, .Height = 100, .Name = item.Name}
                 AddHandler view.Click, Sub() button.PerformClick()
             Else
                 view = New Label With {.AutoSize = True, .Name = item.Name}

@@ -349,9 +349,8 @@ Namespace Microsoft.Office.Interop.Excel
         End Function
 
         Public Function GetColumnWidth(column As Integer) As Double
-            Dim width As Double = 8.43
-            ColumnWidths.TryGetValue(column, width)
-            Return width
+            Dim width As Double
+            Return If(ColumnWidths.TryGetValue(column, width), width, 8.43)
         End Function
 
         Public Sub [Select](Optional Replace As Object = Nothing)

@@ -78,6 +78,8 @@ Namespace Microsoft.Office.Tools.Excel
     Public Class Factory
         Public ReadOnly Property Application As XL.Application
         Private ReadOnly _ribbonFactory As New RibbonFactory
+        ''' <summary>The pane made for the workbook, which the host window docks.</summary>
+        Public Property ActionsPane As Microsoft.Office.Tools.ActionsPane
 
         Public Sub New(application As XL.Application)
             Me.Application = application
@@ -89,7 +91,8 @@ Namespace Microsoft.Office.Tools.Excel
 
         Public Function CreateActionsPane(hostItemProvider As Object, serviceProvider As IServiceProvider, primaryCookie As String,
                                           identifier As String, containerComponent As Object) As Microsoft.Office.Tools.ActionsPane
-            Return New Microsoft.Office.Tools.ActionsPane(Application) With {.Name = identifier}
+            ActionsPane = New Microsoft.Office.Tools.ActionsPane(Application) With {.Name = identifier}
+            Return ActionsPane
         End Function
     End Class
 
