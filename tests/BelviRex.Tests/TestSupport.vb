@@ -90,3 +90,36 @@ Public Class TestHost
         Next
     End Sub
 End Class
+
+''' <summary>
+''' A report type's template filled correctly, and one cell that the schema rejects.
+''' </summary>
+Public Class ReportSample
+    Public ReadOnly Property Type As String
+    ''' <summary>Content rows from sheet row 8 down, column A first.</summary>
+    Public ReadOnly Property GoodRows As String()()
+    Public ReadOnly Property BadRow As Integer
+    Public ReadOnly Property BadColumn As Integer
+    Public ReadOnly Property BadValue As String
+    Public ReadOnly Property BadElement As String
+
+    Public Sub New(type As String, goodRows As String()(), badRow As Integer, badColumn As Integer, badValue As String, badElement As String)
+        Me.Type = type
+        Me.GoodRows = goodRows
+        Me.BadRow = badRow
+        Me.BadColumn = badColumn
+        Me.BadValue = badValue
+        Me.BadElement = badElement
+    End Sub
+
+    ''' <summary>Fills B4, B5 and the good rows of the sheet laid out by the type's template button.</summary>
+    Public Sub Fill(sheet As Microsoft.Office.Interop.Excel.Worksheet)
+        sheet.Cells(4, 2).Value = "0000123"
+        sheet.Cells(5, 2).Value = "2024-06-30"
+        For r = 0 To GoodRows.Length - 1
+            For c = 0 To GoodRows(r).Length - 1
+                sheet.Cells(8 + r, c + 1).Value = GoodRows(r)(c)
+            Next
+        Next
+    End Sub
+End Class
