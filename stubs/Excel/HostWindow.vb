@@ -24,7 +24,7 @@ Namespace ExcelHost
         Public Sub New(host As Host)
             _host = host
             Text = "Excel stand-in - " & host.Workbook.Name
-            WindowState = FormWindowState.Maximized
+            Size = Screen.PrimaryScreen.WorkingArea.Size
 
             _grid.Dock = DockStyle.Fill
             _grid.VirtualMode = True
