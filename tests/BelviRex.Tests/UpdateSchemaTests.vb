@@ -28,12 +28,18 @@ Public Class UpdateSchemaTests
         File.WriteAllText(_configPath, text)
     End Sub
 
-    Private Sub StartService()
+    ''' <summary>Names a free port in the config; returns it.</summary>
+    Private Function PointConfigAtFreePort() As Integer
         Dim probe As New TcpListener(IPAddress.Loopback, 0)
         probe.Start()
         Dim port = DirectCast(probe.LocalEndpoint, IPEndPoint).Port
         probe.Stop()
         WriteConfig(_config.Replace("127.0.0.1:8731", "127.0.0.1:" & port))
+        Return port
+    End Function
+
+    Private Sub StartService()
+        Dim port = PointConfigAtFreePort()
         Dim info As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SchemaService.exe") & """ " & port & " """ & _serviceFolder & """") With {
             .UseShellExecute = False, .RedirectStandardOutput = True}
         _service = Process.Start(info)
@@ -80,6 +86,7 @@ Public Class UpdateSchemaTests
 
     <Fact>
     Public Sub UpdateWithServiceDownSaysNoConnection()
+        PointConfigAtFreePort()
         Using t As New TestHost(withSchemas:=False)
             t.Click("btnUpdateSchema")
             Assert.Contains(t.Dialogs, Function(d) d.Contains("No Connection, Please connect internet!!"))
