@@ -1,5 +1,5 @@
 ' Stand-in for Excel's window: the ribbon's groups, buttons and labels, the active sheet as a grid
-' (typing sets the cell), sheet tabs, and the actions pane docked beside the grid when shown.
+' (typing sets the cell), sheet tabs, and the actions pane docked below the grid when shown.
 Imports System.Drawing
 Imports System.Windows.Forms
 Imports Microsoft.Office.Tools.Ribbon
@@ -43,8 +43,8 @@ Namespace ExcelHost
             AddHandler _grid.CellFormatting, AddressOf Grid_CellFormatting
             AddHandler _grid.RowPostPaint, AddressOf Grid_RowPostPaint
 
-            _pane.Dock = DockStyle.Right
-            _pane.Width = 520
+            _pane.Dock = DockStyle.Bottom
+            _pane.Height = 300
             _pane.Controls.Add(host.ActionsPane)
             host.ActionsPane.Dock = DockStyle.Fill
             _pane.Visible = host.Application.DisplayDocumentActionTaskPane
