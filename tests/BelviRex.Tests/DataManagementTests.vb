@@ -83,6 +83,21 @@ Public Class DataManagementTests
     End Sub
 
     <Fact>
+    Public Sub CreateWithASchemaErrorAsksBeforeOfferingTheSave()
+        Dim sample = SampleOf("MPI")
+        Using t As New TestHost()
+            t.Click("btnGenMPI")
+            sample.Fill(t.Sheet("MPI"))
+            t.Sheet("MPI").Cells(sample.BadRow, sample.BadColumn).Value = sample.BadValue
+
+            t.Click("btnCreateDataFile")
+            Assert.Equal("XML Data File NOT Conform with XML Schema", Pane(t).lblStatus.Text)
+            Assert.Equal({"Xml Format is Invalid Schema, Save?"}, t.Dialogs.Select(Function(d) d.Substring(d.IndexOf(": ") + 2).Trim()))
+            Assert.Equal("", Pane(t).dlgSaveFile.FileName)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ClickOnAnErrorRowSelectsItsCell()
         Dim sample = SampleOf("MPI")
         Using t As New TestHost()
