@@ -42,27 +42,9 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
 
-        Public ReadOnly Property ActiveSheet As Object
-            Get
-                Return ActiveWorkbook.ActiveSheet
-            End Get
-        End Property
-
         Public ReadOnly Property Columns As Range
             Get
                 Return ActiveWorkbook.ActiveSheet.Columns
-            End Get
-        End Property
-
-        Public ReadOnly Property Rows As Range
-            Get
-                Return ActiveWorkbook.ActiveSheet.Rows
-            End Get
-        End Property
-
-        Public ReadOnly Property Cells As Range
-            Get
-                Return ActiveWorkbook.ActiveSheet.Cells
             End Get
         End Property
     End Class
@@ -252,12 +234,6 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        Public ReadOnly Property Application As Application
-            Get
-                Return Parent.Application
-            End Get
-        End Property
-
         Public ReadOnly Property Cells As Range
             Get
                 Return New Range(Me, 1, 1, MaxRow, MaxColumn, RangeKind.Cells)
@@ -397,20 +373,10 @@ Namespace Microsoft.Office.Interop.Excel
                 _range.Worksheet.Version += 1
             End Set
         End Property
-        Public Property Color As Object
     End Class
 
     Public Class Borders
         Public Property ColorIndex As Object
-        Public Property LineStyle As Object
-        Public Property Weight As Object
-    End Class
-
-    Public Class Font
-        Public Property Bold As Object
-        Public Property Size As Object
-        Public Property ColorIndex As Object
-        Public Property Name As Object
     End Class
 
     Public Class Validation
@@ -444,8 +410,6 @@ Namespace Microsoft.Office.Interop.Excel
 
     ''' <summary>A rectangle of cells on one sheet. Cells, Rows and Columns index it by cell, row or column.</summary>
     Public Class Range
-        Implements IEnumerable
-
         Public ReadOnly Property Worksheet As Worksheet
         Friend ReadOnly Row1, Col1, Row2, Col2 As Integer
         Private ReadOnly _kind As RangeKind
@@ -517,12 +481,6 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        Public ReadOnly Property EntireRow As Range
-            Get
-                Return New Range(Worksheet, Row1, 1, Row2, Worksheet.MaxColumn, RangeKind.Rows)
-            End Get
-        End Property
-
         Public ReadOnly Property Row As Integer
             Get
                 Return Row1
@@ -535,15 +493,6 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Select Case _kind
-                    Case RangeKind.Rows : Return Row2 - Row1 + 1
-                    Case RangeKind.Columns : Return Col2 - Col1 + 1
-                    Case Else : Return CInt(Math.Min(Integer.MaxValue, CLng(Row2 - Row1 + 1) * (Col2 - Col1 + 1)))
-                End Select
-            End Get
-        End Property
 
         Private ReadOnly Property IsSingleCell As Boolean
             Get
@@ -573,15 +522,6 @@ Namespace Microsoft.Office.Interop.Excel
                     Next
                 End If
                 Worksheet.Version += 1
-            End Set
-        End Property
-
-        Public Property Value2 As Object
-            Get
-                Return Value
-            End Get
-            Set(v As Object)
-                Value = v
             End Set
         End Property
 
@@ -681,9 +621,6 @@ Namespace Microsoft.Office.Interop.Excel
         End Property
 
         Public ReadOnly Property Borders As New Borders
-        Public ReadOnly Property Font As New Font
-        Public Property WrapText As Object
-        Public Property VerticalAlignment As Object
 
         Public ReadOnly Property Validation As Validation
             Get
@@ -698,10 +635,6 @@ Namespace Microsoft.Office.Interop.Excel
             Return True
         End Function
 
-        Public Function Activate() As Object
-            Return [Select]()
-        End Function
-
         ''' <summary>Clears values and formats.</summary>
         Public Function Clear() As Object
             ClearValues()
@@ -710,20 +643,6 @@ Namespace Microsoft.Office.Interop.Excel
             Worksheet.Alignments.SetValue(Row1, Col1, Row2, Col2, Nothing)
             Worksheet.Version += 1
             Return True
-        End Function
-
-        Public Function ClearContents() As Object
-            ClearValues()
-            Worksheet.Version += 1
-            Return True
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Dim items As New List(Of Range)
-            For i As Integer = 1 To Math.Min(Count, 100000)
-                items.Add(Pick(i, Nothing))
-            Next
-            Return items.GetEnumerator()
         End Function
     End Class
 

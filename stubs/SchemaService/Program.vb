@@ -136,10 +136,7 @@ Module Program
     ''' </summary>
     Private Function FindSchemaFile(ByVal schemaName As String) As String
         schemaName = schemaName.Trim()
-        If schemaName = "" OrElse schemaName.IndexOfAny(New Char() {"/"c, "\"c, ":"c}) >= 0 OrElse
-           schemaName.IndexOfAny(Path.GetInvalidFileNameChars()) >= 0 OrElse Not Directory.Exists(schemaFolder) Then
-            Return Nothing
-        End If
+        If Not Directory.Exists(schemaFolder) Then Return Nothing
         For Each schemaFile As String In Directory.GetFiles(schemaFolder, "*.xsd")
             If String.Equals(Path.GetFileNameWithoutExtension(schemaFile), schemaName, StringComparison.OrdinalIgnoreCase) Then
                 Return schemaFile
