@@ -493,7 +493,6 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-
         Private ReadOnly Property IsSingleCell As Boolean
             Get
                 Return Row1 = Row2 AndAlso Col1 = Col2
