@@ -54,6 +54,17 @@ Public Class MPITests
     End Sub
 
     <Fact>
+    Public Sub TemplateButtonWithoutTheSchemaSaysSoAndAddsNoSheet()
+        Using t As New TestHost()
+            File.Delete(Path.Combine(TestHost.SchemaFolder, "DfMPI.xsd"))
+            t.Click("btnGenMPI")
+            Assert.Equal({"Warning: XML Schema ""DfMPI"" NOT Exist, Please Update XML Schemas"}, t.Dialogs.Select(Function(d) d.Trim()))
+            Assert.Equal(1, t.Workbook.Sheets.Count)
+            Assert.False(t.ThisWorkbook.isDraft)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub GoodRowsPassSchemaAndRulesWrongCodeAndDateFailOnTheirRows()
         Using t As New TestHost()
             ReportChecks.Layout(t, Sample)
