@@ -18,12 +18,8 @@ Public Class DataManagementTests
         Return DirectCast(GetType(DataManagementTests).Assembly.GetType("BelviRex.Tests." & type & "Tests").GetField("Sample").GetValue(Nothing), ReportSample)
     End Function
 
-    Private Shared Function Pane(t As TestHost) As PaneCtrl
-        Return DirectCast(t.ThisWorkbook.ActionsPane.Controls(0), PaneCtrl)
-    End Function
-
     Private Shared Function SchemaErrorRows(t As TestHost) As List(Of DataGridViewRow)
-        Return Pane(t).gdvSchemaValidation.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).ToList()
+        Return t.Pane.gdvSchemaValidation.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).ToList()
     End Function
 
     <Theory>
@@ -35,13 +31,13 @@ Public Class DataManagementTests
             sample.Fill(t.Sheet(type))
 
             t.Click("btnValidation")
-            Assert.Equal("Validated XML Successfully", Pane(t).lblStatus.Text)
-            Assert.Equal("0000123", Pane(t).lblOrgId.Text)
-            Assert.Equal("2024-06-30", Pane(t).lblDsDate.Text)
+            Assert.Equal("Validated XML Successfully", t.Pane.lblStatus.Text)
+            Assert.Equal("0000123", t.Pane.lblOrgId.Text)
+            Assert.Equal("2024-06-30", t.Pane.lblDsDate.Text)
 
             t.Sheet(type).Cells(sample.BadRow, sample.BadColumn).Value = sample.BadValue
             t.Click("btnValidation")
-            Assert.Equal("XML Data File NOT Conform with XML Schema", Pane(t).lblStatus.Text)
+            Assert.Equal("XML Data File NOT Conform with XML Schema", t.Pane.lblStatus.Text)
             Dim rows = SchemaErrorRows(t)
             Assert.Contains(rows, Function(r) CStr(r.Cells(0).Value) = sample.BadRow.ToString() AndAlso CStr(r.Cells(2).Value).StartsWith("<" & sample.BadElement))
             Assert.Empty(t.Dialogs)
@@ -60,7 +56,7 @@ Public Class DataManagementTests
             SampleOf(type).Fill(t.Sheet(type))
 
             t.Click("btnCreateDataFile")
-            Dim results = Pane(t)
+            Dim results = t.Pane
             Assert.Equal("MDMS_20240630_" & type, results.dlgSaveFile.FileName)
             Assert.Single(t.Dialogs)
 
@@ -91,9 +87,9 @@ Public Class DataManagementTests
             t.Sheet("MPI").Cells(sample.BadRow, sample.BadColumn).Value = sample.BadValue
 
             t.Click("btnCreateDataFile")
-            Assert.Equal("XML Data File NOT Conform with XML Schema", Pane(t).lblStatus.Text)
+            Assert.Equal("XML Data File NOT Conform with XML Schema", t.Pane.lblStatus.Text)
             Assert.Equal({"Xml Format is Invalid Schema, Save?"}, t.Dialogs.Select(Function(d) d.Substring(d.IndexOf(": ") + 2).Trim()))
-            Assert.Equal("", Pane(t).dlgSaveFile.FileName)
+            Assert.Equal("", t.Pane.dlgSaveFile.FileName)
         End Using
     End Sub
 
@@ -108,13 +104,13 @@ Public Class DataManagementTests
             t.Click("btnValidation")
             Dim index = SchemaErrorRows(t).FindIndex(Function(r) CStr(r.Cells(2).Value).StartsWith("<" & sample.BadElement))
 
-            Click(Pane(t), "gdvSchemaValidation_CellClick", index)
+            Click(t.Pane, "gdvSchemaValidation_CellClick", index)
             Assert.Equal({sample.BadRow, sample.BadColumn}, {sheet.SelectedRange.Row, sheet.SelectedRange.Column})
 
             sheet.Cells(sample.BadRow, sample.BadColumn).Value = sample.GoodRows(sample.BadRow - 8)(sample.BadColumn - 1)
             sheet.Cells(4, 2).Value = ""
             t.Click("btnValidation")
-            Click(Pane(t), "gdvCustomValidation_CellClick", 0)
+            Click(t.Pane, "gdvCustomValidation_CellClick", 0)
             Assert.Equal({4, 2}, {sheet.SelectedRange.Row, sheet.SelectedRange.Column})
         End Using
     End Sub

@@ -22,7 +22,7 @@ Public Class ESRTests
 
     ''' <summary>The sheet's schema errors as ribbon part .4 finds them: row, message, element XML, parent XML.</summary>
     Private Shared Function SchemaErrors(t As TestHost) As String()()
-        Dim xml = DirectCast(t.ThisWorkbook.ActionsPane.Controls(0), PaneCtrl).RemoveTextTimeInDate(ESR.GenerateXml_byValidation(Rows(t)))
+        Dim xml = t.Pane.RemoveTextTimeInDate(ESR.GenerateXml_byValidation(Rows(t)))
         ESR.schemaValidationErrors = ""
         ESR.ValidateXML("", xml)
         Return ESR.schemaValidationErrors.Split(Chr(1)).Skip(1).Select(Function(e) e.Split(Chr(2))).ToArray()

@@ -14,7 +14,7 @@ Public Class FCDTests
 
     Private Shared Function SchemaErrors(t As TestHost) As String()
         FCD.schemaValidationErrors = ""
-        FCD.ValidateXML("", ReportChecks.Pane(t).RemoveTextTimeInDate(FCD.GenerateXml_byValidation(Rows(t))))
+        FCD.ValidateXML("", t.Pane.RemoveTextTimeInDate(FCD.GenerateXml_byValidation(Rows(t))))
         Return ReportChecks.Entries(FCD.schemaValidationErrors, schema:=True)
     End Function
 

@@ -14,7 +14,7 @@ Public Class HPITests
 
     Private Shared Function SchemaErrors(t As TestHost) As String()
         HPI.schemaValidationErrors = ""
-        HPI.ValidateXML("", ReportChecks.Pane(t).RemoveTextTimeInDate(HPI.GenerateXml_byValidation(Rows(t))))
+        HPI.ValidateXML("", t.Pane.RemoveTextTimeInDate(HPI.GenerateXml_byValidation(Rows(t))))
         Return ReportChecks.Entries(HPI.schemaValidationErrors, schema:=True)
     End Function
 

@@ -22,7 +22,7 @@ Public Class ISRTests
 
     ''' <summary>The sheet's schema errors as ribbon part .4 finds them: row, message, element XML, parent XML.</summary>
     Private Shared Function SchemaErrors(t As TestHost) As String()()
-        Dim xml = DirectCast(t.ThisWorkbook.ActionsPane.Controls(0), PaneCtrl).RemoveTextTimeInDate(ISR.GenerateXml_byValidation(Rows(t)))
+        Dim xml = t.Pane.RemoveTextTimeInDate(ISR.GenerateXml_byValidation(Rows(t)))
         ISR.schemaValidationErrors = ""
         ISR.ValidateXML("", xml)
         Return ISR.schemaValidationErrors.Split(Chr(1)).Skip(1).Select(Function(e) e.Split(Chr(2))).ToArray()

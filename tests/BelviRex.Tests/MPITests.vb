@@ -17,7 +17,7 @@ Public Class MPITests
 
     Private Shared Function SchemaErrors(t As TestHost) As String()
         MPI.schemaValidationErrors = ""
-        MPI.ValidateXML("", ReportChecks.Pane(t).RemoveTextTimeInDate(MPI.GenerateXml_byValidation(Rows(t))))
+        MPI.ValidateXML("", t.Pane.RemoveTextTimeInDate(MPI.GenerateXml_byValidation(Rows(t))))
         Return ReportChecks.Entries(MPI.schemaValidationErrors, schema:=True)
     End Function
 
@@ -40,9 +40,9 @@ Public Class MPITests
     Public Sub TemplateButtonPressedAgainThenAnotherTypeBothWork()
         Using t As New TestHost()
             ReportChecks.Layout(t, Sample)
-            Dim firstPane = ReportChecks.Pane(t)
+            Dim firstPane = t.Pane
             t.Click("btnGenMPI")
-            Assert.NotSame(firstPane, ReportChecks.Pane(t))
+            Assert.NotSame(firstPane, t.Pane)
             Assert.Equal(1, t.Workbook.Sheets.Cast(Of Worksheet)().Count(Function(s) s.Name = "MPI"))
             ReportChecks.AssertTemplate(t, "MPI", 19, "M_V0ITT", 57, 14, "Transaction Type")
             Assert.Equal({"0000123", ""}, {t.Sheet("MPI").GetText(4, 2), t.Sheet("MPI").GetText(8, 1)})
@@ -134,10 +134,6 @@ Friend Module ReportChecks
 
     Function SheetIndex(t As TestHost, type As String) As Integer
         Return WorkbookContentManager.GetSheetIndexByName(t.Workbook, type)
-    End Function
-
-    Function Pane(t As TestHost) As PaneCtrl
-        Return DirectCast(t.ThisWorkbook.ActionsPane.Controls(0), PaneCtrl)
     End Function
 
     ''' <summary>Lays out the sheet with the type's template button and fills B4, B5 and the rows (the sample's good rows by default).</summary>

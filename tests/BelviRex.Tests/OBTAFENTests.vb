@@ -29,7 +29,7 @@ Public Class OBTAFENTests
 
     ''' <summary>The sheet's schema errors as ribbon part .4 finds them: row, message, element XML, parent XML.</summary>
     Private Shared Function SchemaErrors(t As TestHost) As String()()
-        Dim xml = DirectCast(t.ThisWorkbook.ActionsPane.Controls(0), PaneCtrl).RemoveTextTimeInDate(OBTAFEN.GenerateXml_byValidation(Rows(t)))
+        Dim xml = t.Pane.RemoveTextTimeInDate(OBTAFEN.GenerateXml_byValidation(Rows(t)))
         OBTAFEN.schemaValidationErrors = ""
         OBTAFEN.ValidateXML("", xml)
         Return OBTAFEN.schemaValidationErrors.Split(Chr(1)).Skip(1).Select(Function(e) e.Split(Chr(2))).ToArray()

@@ -14,7 +14,7 @@ Public Class OPITests
 
     Private Shared Function SchemaErrors(t As TestHost) As String()
         OPI.schemaValidationErrors = ""
-        OPI.ValidateXML("", ReportChecks.Pane(t).RemoveTextTimeInDate(OPI.GenerateXml_byValidation(Rows(t))))
+        OPI.ValidateXML("", t.Pane.RemoveTextTimeInDate(OPI.GenerateXml_byValidation(Rows(t))))
         Return ReportChecks.Entries(OPI.schemaValidationErrors, schema:=True)
     End Function
 

@@ -14,7 +14,7 @@ Public Class RPITests
 
     Private Shared Function SchemaErrors(t As TestHost) As String()
         RPI.schemaValidationErrors = ""
-        RPI.ValidateXML("", ReportChecks.Pane(t).RemoveTextTimeInDate(RPI.GenerateXml_byValidation(Rows(t))))
+        RPI.ValidateXML("", t.Pane.RemoveTextTimeInDate(RPI.GenerateXml_byValidation(Rows(t))))
         Return ReportChecks.Entries(RPI.schemaValidationErrors, schema:=True)
     End Function
 

@@ -60,6 +60,13 @@ Public Class TestHost
         End Get
     End Property
 
+    ''' <summary>The results pane the template button put first in the actions pane.</summary>
+    Public ReadOnly Property Pane As BelviRex.PaneCtrl
+        Get
+            Return DirectCast(ThisWorkbook.ActionsPane.Controls(0), BelviRex.PaneCtrl)
+        End Get
+    End Property
+
     Public Function Sheet(name As String) As Microsoft.Office.Interop.Excel.Worksheet
         Return DirectCast(Host.Workbook.Sheets(name), Microsoft.Office.Interop.Excel.Worksheet)
     End Function
