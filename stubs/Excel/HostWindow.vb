@@ -20,6 +20,7 @@ Namespace ExcelHost
         Private _shownSheet As Excel.Worksheet
         Private _shownVersion As Integer = -1
         Private _shownSheetCount As Integer = -1
+        Private _shownSelection As Excel.Range
 
         Public Sub New(host As Host)
             _host = host
@@ -135,10 +136,12 @@ Namespace ExcelHost
                 _grid.Columns(c - 1).Visible = Not Sheet.IsColumnHidden(c)
                 _grid.Columns(c - 1).Width = CInt(Math.Min(400, Sheet.GetColumnWidth(c) * 7 + 5))
             Next
+            ' The cursor moves only when the program selected a cell; otherwise it stays where the user put it.
             Dim selected = Sheet.SelectedRange
-            If selected IsNot Nothing AndAlso selected.Row <= VisibleRows AndAlso selected.Column <= VisibleColumns AndAlso Not Sheet.IsColumnHidden(selected.Column) Then
+            If selected IsNot _shownSelection AndAlso selected IsNot Nothing AndAlso selected.Row <= VisibleRows AndAlso selected.Column <= VisibleColumns AndAlso Not Sheet.IsColumnHidden(selected.Column) Then
                 _grid.CurrentCell = _grid(selected.Column - 1, selected.Row - 1)
             End If
+            _shownSelection = selected
             _grid.Invalidate()
         End Sub
 
