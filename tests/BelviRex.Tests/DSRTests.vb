@@ -29,14 +29,14 @@ Public Class DSRTests
         Dim xml = t.Pane.RemoveTextTimeInDate(DSR.GenerateXml_byValidation(Rows(t)))
         DSR.schemaValidationErrors = ""
         DSR.ValidateXML("", xml)
-        Return DSR.schemaValidationErrors.Split(Chr(1)).Skip(1).Select(Function(e) e.Split(Chr(2))).ToArray()
+        Return ReportChecks.Records(DSR.schemaValidationErrors)
     End Function
 
     ''' <summary>The sheet's custom errors, each as "row: message".</summary>
     Private Shared Function CustomErrors(t As TestHost) As String()
         DSR.customValidationErrors = ""
         DSR.CustomValidateExcelContent(Rows(t))
-        Return DSR.customValidationErrors.Split(Chr(1)).Skip(1).Select(Function(e) e.Replace(Chr(2), ": ")).ToArray()
+        Return ReportChecks.Records(DSR.customValidationErrors).Select(Function(f) String.Join(": ", f)).ToArray()
     End Function
 
     ''' <summary>
@@ -51,10 +51,6 @@ Public Class DSRTests
             sheet.Cells(row, columns(i)).Value = values(i)
         Next
     End Sub
-
-    Private Shared Function Texts(node As XmlNode, xpath As String) As String
-        Return String.Join(",", node.SelectNodes(xpath).Cast(Of XmlNode)().Select(Function(n) n.InnerText))
-    End Function
 
     <Fact>
     Public Sub TemplateButtonLaysOutHeaderHeadingsCodeListsAndLocks()

@@ -25,18 +25,14 @@ Public Class ESRTests
         Dim xml = t.Pane.RemoveTextTimeInDate(ESR.GenerateXml_byValidation(Rows(t)))
         ESR.schemaValidationErrors = ""
         ESR.ValidateXML("", xml)
-        Return ESR.schemaValidationErrors.Split(Chr(1)).Skip(1).Select(Function(e) e.Split(Chr(2))).ToArray()
+        Return ReportChecks.Records(ESR.schemaValidationErrors)
     End Function
 
     ''' <summary>The sheet's custom errors, each as "row: message".</summary>
     Private Shared Function CustomErrors(t As TestHost) As String()
         ESR.customValidationErrors = ""
         ESR.CustomValidateExcelContent(Rows(t))
-        Return ESR.customValidationErrors.Split(Chr(1)).Skip(1).Select(Function(e) e.Replace(Chr(2), ": ")).ToArray()
-    End Function
-
-    Private Shared Function Texts(node As XmlNode, xpath As String) As String
-        Return String.Join(",", node.SelectNodes(xpath).Cast(Of XmlNode)().Select(Function(n) n.InnerText))
+        Return ReportChecks.Records(ESR.customValidationErrors).Select(Function(f) String.Join(": ", f)).ToArray()
     End Function
 
     <Fact>

@@ -25,18 +25,14 @@ Public Class FFRTests
         Dim xml = t.Pane.RemoveTextTimeInDate(FFR.GenerateXml_byValidation(Rows(t)))
         FFR.schemaValidationErrors = ""
         FFR.ValidateXML("", xml)
-        Return FFR.schemaValidationErrors.Split(Chr(1)).Skip(1).Select(Function(e) e.Split(Chr(2))).ToArray()
+        Return ReportChecks.Records(FFR.schemaValidationErrors)
     End Function
 
     ''' <summary>The sheet's custom errors, each as "row: message".</summary>
     Private Shared Function CustomErrors(t As TestHost) As String()
         FFR.customValidationErrors = ""
         FFR.CustomValidateExcelContent(Rows(t))
-        Return FFR.customValidationErrors.Split(Chr(1)).Skip(1).Select(Function(e) e.Replace(Chr(2), ": ")).ToArray()
-    End Function
-
-    Private Shared Function Texts(node As XmlNode, xpath As String) As String
-        Return String.Join(",", node.SelectNodes(xpath).Cast(Of XmlNode)().Select(Function(n) n.InnerText))
+        Return ReportChecks.Records(FFR.customValidationErrors).Select(Function(f) String.Join(": ", f)).ToArray()
     End Function
 
     <Fact>

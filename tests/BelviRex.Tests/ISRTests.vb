@@ -25,11 +25,7 @@ Public Class ISRTests
         Dim xml = t.Pane.RemoveTextTimeInDate(ISR.GenerateXml_byValidation(Rows(t)))
         ISR.schemaValidationErrors = ""
         ISR.ValidateXML("", xml)
-        Return ISR.schemaValidationErrors.Split(Chr(1)).Skip(1).Select(Function(e) e.Split(Chr(2))).ToArray()
-    End Function
-
-    Private Shared Function Texts(node As XmlNode, xpath As String) As String
-        Return String.Join(",", node.SelectNodes(xpath).Cast(Of XmlNode)().Select(Function(n) n.InnerText))
+        Return ReportChecks.Records(ISR.schemaValidationErrors)
     End Function
 
     <Fact>
@@ -85,7 +81,7 @@ Public Class ISRTests
             Next
             ISR.CustomValidateExcelContent(Rows(t))
             Assert.Equal({"1: Must have Header Name", "2: Must have Header Type", "3: Must have Header SchemaVersion", "4: Must have Header OraganizationId", "5: Must have Header Data Set Date"},
-                         ISR.customValidationErrors.Split(Chr(1)).Skip(1).Select(Function(e) e.Replace(Chr(2), ": ")))
+                         ReportChecks.Records(ISR.customValidationErrors).Select(Function(f) String.Join(": ", f)))
         End Using
     End Sub
 

@@ -191,10 +191,14 @@ Friend Module ReportChecks
         Return copy
     End Function
 
+    ''' <summary>A module's error text as its entries, each split into its fields: row, message, and for schema errors the element and parent XML.</summary>
+    Function Records(text As String) As String()()
+        Return If(text, "").Split(CChar(SystemConstant.RowSeparator)).Skip(1).Select(Function(e) e.Split(CChar(SystemConstant.ColumnSeparator))).ToArray()
+    End Function
+
     ''' <summary>A module's error text as "row|message" entries, or "row|element" for schema errors.</summary>
     Function Entries(text As String, Optional schema As Boolean = False) As String()
-        Return If(text, "").Split(CChar(SystemConstant.RowSeparator)).Skip(1).
-            Select(Function(e) e.Split(CChar(SystemConstant.ColumnSeparator))).
+        Return Records(text).
             Select(Function(f) f(0) & "|" & If(schema, f(2).Substring(1, f(2).IndexOfAny({">"c, " "c, "/"c}) - 1), f(1))).ToArray()
     End Function
 
@@ -236,6 +240,11 @@ Friend Module ReportChecks
         Assert.Equal(1, t.ThisWorkbook.ActionsPane.Controls.Count)
         Assert.IsType(Of PaneCtrl)(t.ThisWorkbook.ActionsPane.Controls(0))
     End Sub
+
+    ''' <summary>The inner texts of the nodes at xpath, joined by commas.</summary>
+    Function Texts(node As XmlNode, xpath As String) As String
+        Return String.Join(",", node.SelectNodes(xpath).Cast(Of XmlNode)().Select(Function(n) n.InnerText))
+    End Function
 
     Function Load(xml As String) As XmlDocument
         Dim doc As New XmlDocument()

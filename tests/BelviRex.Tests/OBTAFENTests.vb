@@ -32,18 +32,14 @@ Public Class OBTAFENTests
         Dim xml = t.Pane.RemoveTextTimeInDate(OBTAFEN.GenerateXml_byValidation(Rows(t)))
         OBTAFEN.schemaValidationErrors = ""
         OBTAFEN.ValidateXML("", xml)
-        Return OBTAFEN.schemaValidationErrors.Split(Chr(1)).Skip(1).Select(Function(e) e.Split(Chr(2))).ToArray()
+        Return ReportChecks.Records(OBTAFEN.schemaValidationErrors)
     End Function
 
     ''' <summary>The sheet's custom errors, each as "row: message".</summary>
     Private Shared Function CustomErrors(t As TestHost) As String()
         OBTAFEN.customValidationErrors = ""
         OBTAFEN.CustomValidateExcelContent(Rows(t))
-        Return OBTAFEN.customValidationErrors.Split(Chr(1)).Skip(1).Select(Function(e) e.Replace(Chr(2), ": ")).ToArray()
-    End Function
-
-    Private Shared Function Texts(node As XmlNode, xpath As String) As String
-        Return String.Join(",", node.SelectNodes(xpath).Cast(Of XmlNode)().Select(Function(n) n.InnerText))
+        Return ReportChecks.Records(OBTAFEN.customValidationErrors).Select(Function(f) String.Join(": ", f)).ToArray()
     End Function
 
     <Fact>
