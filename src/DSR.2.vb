@@ -10,7 +10,7 @@ Partial Public Class DSR
     ''' classification lists to hidden columns from 49 onward, and list validations to the coded
     ''' field columns. It then writes headings on contentHeaderRow for columns 1 to 30, autofits,
     ''' and locks rows. It can be rerun, because each rule is deleted before it is added again.
-    ''' Errors inside the list and validation block are swallowed; any other error ends the run with
+    ''' Errors inside the list and validation block are shown in a message box and the run goes on; any other error ends the run with
     ''' a message box.
     ''' </summary>
     Public Shared Sub RenderTemplate()
@@ -549,6 +549,7 @@ Partial Public Class DSR
                                                     & "")
                     cell16.ColumnWidth = 20
                 Catch ex As Exception
+                    MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End Try
 
                 ' ----------------------------------------------
