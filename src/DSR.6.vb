@@ -218,11 +218,15 @@ Partial Public Class DSR
         xmlFile = System.Xml.XmlReader.Create(xsdPath)
         ' Create the XmlDocument.
         Dim doc As New System.Xml.XmlDocument()
-        ' With no resolver, loading the document does not fetch external resources.
-        doc.XmlResolver = Nothing
-        doc.LoadXml(strXML)
-        'Add the schema to the collection. 
-        doc.Schemas.Add("", xmlFile)
+        Try
+            ' With no resolver, loading the document does not fetch external resources.
+            doc.XmlResolver = Nothing
+            doc.LoadXml(strXML)
+            'Add the schema to the collection. 
+            doc.Schemas.Add("", xmlFile)
+        Finally
+            xmlFile.Close()
+        End Try
         ' Validate the XML file. 
         doc.Validate(AddressOf ValidationEventHandler)
     End Sub
@@ -349,8 +353,8 @@ Partial Public Class DSR
             validationException = e.Exception
 
             ' get SourceObject
-            Dim sourceObject As System.Xml.XmlElement
-            sourceObject = validationException.SourceObject
+            Dim sourceObject As System.Xml.XmlNode
+            sourceObject = CType(validationException.SourceObject, System.Xml.XmlNode)
 
             '' get Error header name
             Dim ErrName As String = sourceObject.OuterXml
@@ -358,7 +362,8 @@ Partial Public Class DSR
             Dim parentNodeXML As String
             ' LineNo is taken from the parent element, because the failing element is a field
             ' inside a detail group that carries the attribute.
-            parentNodeXML = CType(sourceObject.ParentNode, Xml.XmlElement).OuterXml
+            parentNodeXML = ""
+            If TypeOf sourceObject.ParentNode Is Xml.XmlElement Then parentNodeXML = sourceObject.ParentNode.OuterXml
             Dim lineNo As String = ""
             ' if the parent node has a LineNo, use it
             If parentNodeXML.IndexOf("LineNo") <> 0 Then
