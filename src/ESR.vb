@@ -186,6 +186,7 @@ Public Class ESR
                         .ColumnWidth = 20
                     End With
                 Catch ex As Exception
+                    MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End Try
                 'Remove Validation for Content Row
                 For i As Integer = 0 To 30
@@ -821,15 +822,16 @@ Public Class ESR
         ' lacks one.
         xsdPath = dataSchemaDirectory & Globals.ThisWorkbook.tempDataFileName & ".xsd"
 
-        Dim Reader As XmlReader = XmlReader.Create(xsdPath)
-        Dim xmlDoc As New XmlDocument()
-        ' With no resolver, loading the report does not fetch external resources it references.
-        xmlDoc.XmlResolver = Nothing
-        xmlDoc.LoadXml(strXML)
-        xmlDoc.Schemas.Add("", Reader)
-        ' Schema errors do not throw; each one goes to ValidationEventHandler and is collected in
-        ' schemaValidationErrors.
-        xmlDoc.Validate(AddressOf ValidationEventHandler)
+        Using Reader As XmlReader = XmlReader.Create(xsdPath)
+            Dim xmlDoc As New XmlDocument()
+            ' With no resolver, loading the report does not fetch external resources it references.
+            xmlDoc.XmlResolver = Nothing
+            xmlDoc.LoadXml(strXML)
+            xmlDoc.Schemas.Add("", Reader)
+            ' Schema errors do not throw; each one goes to ValidationEventHandler and is collected in
+            ' schemaValidationErrors.
+            xmlDoc.Validate(AddressOf ValidationEventHandler)
+        End Using
     End Sub
     ''' <summary>
     ''' The header checks stop at the first row once customValidationErrors is non-empty. Content
@@ -897,15 +899,15 @@ Public Class ESR
             objValidationException = e.Exception
 
 
-            Dim objSourceObject As System.Xml.XmlElement
-            ' If the source is not an XmlElement, or its parent is not one, the conversion throws.
-            ' The outer catch then records nothing for this event.
-            objSourceObject = objValidationException.SourceObject
+            Dim objSourceObject As System.Xml.XmlNode
+            ' When the parent is not an element, as for an attribute or the root element, the
+            ' parent markup is left empty.
+            objSourceObject = DirectCast(objValidationException.SourceObject, System.Xml.XmlNode)
             Dim sourceXml As String = objSourceObject.OuterXml
 
             Dim objSourceParent As System.Xml.XmlElement
-            objSourceParent = DirectCast(objSourceObject.ParentNode, System.Xml.XmlElement)
-            Dim sourceParentXml As String = objSourceParent.OuterXml
+            objSourceParent = TryCast(objSourceObject.ParentNode, System.Xml.XmlElement)
+            Dim sourceParentXml As String = If(objSourceParent Is Nothing, "", objSourceParent.OuterXml)
 
             Dim rowValue As String = ""
             ' The effective rule is that a LineNo attribute on the parent becomes the row. The
