@@ -1060,10 +1060,9 @@ Public Class FCD
                     ' any of the four starts a new end investor.
                     pCurrentEndInvestorId = StringUtility.nullToEmptyString(row.cells(6).ToString()) & StringUtility.nullToEmptyString(row.cells(7).ToString()) & StringUtility.nullToEmptyString(row.cells(8).ToString()) & StringUtility.nullToEmptyString(row.cells(9).ToString())
 
-                    ' Both previous keys are empty on the first row, so the first row always lands
-                    ' here and fills slot 0 of all three arrays. This branch is also taken after a
-                    ' row whose role and end investor cells were all empty.
-                    If (pProviderRoleAndReponsibility + pEndInvestorId) = String.Empty Then
+                    ' Only the first row lands here, while slot 0 of the group array is still
+                    ' empty, and it fills slot 0 of all three arrays.
+                    If DF_FCDContentRecordGroupArray(0) Is Nothing Then
 
                         DF_FCDContentRecordGroupArray(dataRowCoRowCount) = New ClsFCD.DF_FCDContentRecordGroup()
                         With DF_FCDContentRecordGroupArray(dataRowCoRowCount)
@@ -1470,18 +1469,19 @@ Public Class FCD
         ' For a tempDataFileName of "X" this gives "Schemas\X.xsd" under the directory above.
         xsdPath = pSchemaDir & Globals.ThisWorkbook.tempDataFileName & ".xsd"
 
-        Dim r As XmlReader = XmlReader.Create(xsdPath)
-        Dim d As XmlDocument = New XmlDocument()
-        ' With no resolver, nothing outside the string itself is fetched while loading.
-        d.XmlResolver = Nothing
+        Using r As XmlReader = XmlReader.Create(xsdPath)
+            Dim d As XmlDocument = New XmlDocument()
+            ' With no resolver, nothing outside the string itself is fetched while loading.
+            d.XmlResolver = Nothing
 
-        ' Malformed XML throws here, before validation starts, and that error is not reported by
-        ' row.
-        d.LoadXml(strXML)
-        d.Schemas.Add("", r)
-        ' Because a handler is supplied, each schema error goes to the handler and validation
-        ' continues, so one run collects all errors.
-        d.Validate(AddressOf ValidationEventHandler)
+            ' Malformed XML throws here, before validation starts, and that error is not reported by
+            ' row.
+            d.LoadXml(strXML)
+            d.Schemas.Add("", r)
+            ' Because a handler is supplied, each schema error goes to the handler and validation
+            ' continues, so one run collects all errors.
+            d.Validate(AddressOf ValidationEventHandler)
+        End Using
     End Sub
 
     ''' <summary>
@@ -1688,27 +1688,28 @@ Public Class FCD
 
         Dim pRowNumber As Integer = 0
 
-        ' Errors are recorded only when the source node is an element whose parent is an element.
-        ' Otherwise a cast throws and this Catch ends the handler.
+        ' Errors are recorded when the source object is an XML node, such as an element or an
+        ' attribute. Otherwise a cast throws and this Catch ends the handler.
         Try
             Dim pValidationException As System.Xml.Schema.XmlSchemaValidationException
-            Dim pErrorNode As System.Xml.XmlElement
+            Dim pErrorNode As System.Xml.XmlNode
 
             Dim pErrorElementXML As String
             Dim pErrorChildElementXML As String
 
             pValidationException = CType(e.Exception, System.Xml.Schema.XmlSchemaValidationException)
-            pErrorNode = CType(pValidationException.SourceObject, System.Xml.XmlElement)
+            pErrorNode = CType(pValidationException.SourceObject, System.Xml.XmlNode)
 
             pErrorElementXML = pErrorNode.OuterXml
             ' The row number is looked up in the parent's outer XML, not in the failing element's
-            ' own XML.
-            pErrorChildElementXML = CType(pErrorNode.ParentNode, System.Xml.XmlElement).OuterXml
+            ' own XML. A parent that is not an element, as for an attribute or the root element,
+            ' gives an empty text.
+            pErrorChildElementXML = If(TypeOf pErrorNode.ParentNode Is System.Xml.XmlElement, pErrorNode.ParentNode.OuterXml, "")
 
             Dim pErrorLineNumber As String = ""
 
-            ' Outer XML starts with "<", so IndexOf never returns 0 here. The test is true whether
-            ' or not LineNo is present.
+            ' IndexOf never returns 0 here, as outer XML starts with "<" and an empty text gives
+            ' -1. The test is true whether or not LineNo is present.
             If pErrorChildElementXML.IndexOf("LineNo") <> 0 Then
 
                 Try
