@@ -1075,18 +1075,19 @@ Public Class FFR
         End If
         xsdPath = SchemaDirectoryValue & Globals.ThisWorkbook.tempDataFileName & ".xsd"
 
-        Dim schemaReader As XmlReader = XmlReader.Create(xsdPath)
-        Dim doc As XmlDocument = New XmlDocument
-        ' With no resolver, external resources referenced by the XML are not fetched while
-        ' loading.
-        doc.XmlResolver = Nothing
-        doc.LoadXml(CStr(strXML))
+        Using schemaReader As XmlReader = XmlReader.Create(xsdPath)
+            Dim doc As XmlDocument = New XmlDocument
+            ' With no resolver, external resources referenced by the XML are not fetched while
+            ' loading.
+            doc.XmlResolver = Nothing
+            doc.LoadXml(CStr(strXML))
 
-        'Add the schema to the XMLDocument -- to validate
-        doc.Schemas.Add("", schemaReader)
-        ' Because a handler is supplied, schema errors do not throw. Each error calls the handler
-        ' and validation carries on.
-        doc.Validate(AddressOf FFR.ValidationEventHandler)
+            'Add the schema to the XMLDocument -- to validate
+            doc.Schemas.Add("", schemaReader)
+            ' Because a handler is supplied, schema errors do not throw. Each error calls the handler
+            ' and validation carries on.
+            doc.Validate(AddressOf FFR.ValidationEventHandler)
+        End Using
 
     End Sub
 
@@ -1184,9 +1185,9 @@ Public Class FFR
 
         Dim errScriptNo As Integer = 0
         Dim valException As XmlSchemaValidationException
-        Dim valSourceObject As XmlElement
+        Dim valSourceObject As XmlNode
         Dim valOuterXML As String
-        Dim valParent As XmlElement
+        Dim valParent As XmlNode
         Dim valParentOuterXML As String
         Dim lineNoValue As String = ""
         Dim lineNoStartString As String
@@ -1194,14 +1195,14 @@ Public Class FFR
         Try
             valException = CType(e.Exception, System.Xml.Schema.XmlSchemaValidationException)
 
-            valSourceObject = CType(valException.SourceObject, System.Xml.XmlElement)
+            valSourceObject = CType(valException.SourceObject, System.Xml.XmlNode)
 
             valOuterXML = valSourceObject.OuterXml()
 
 
-            valParent = CType(valSourceObject.ParentNode, System.Xml.XmlElement)
+            valParent = valSourceObject.ParentNode
 
-            valParentOuterXML = valParent.OuterXml()
+            valParentOuterXML = If(TypeOf valParent Is System.Xml.XmlElement, valParent.OuterXml(), "")
 
             lineNoValue = ""
 
