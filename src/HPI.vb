@@ -82,9 +82,9 @@ Public Class HPI
                 Try
                     ' Get the list of values used in cells
                     ProvidersRoleandResponsibility = SchemaManager.GetClassificationValueList(currentSchemaFileName, "M_V0PRR")
-                    ' These fetches and the writes below share one Try with an empty Catch. A
-                    ' failure stops the remaining lists from being written, and no message is
-                    ' shown.
+                    ' These fetches and the writes below share one Try. A failure stops the
+                    ' remaining lists from being written, and the error is passed on to the
+                    ' outer Catch, which shows it.
                     EndInvestorIdTypes = SchemaManager.GetClassificationValueList(currentSchemaFileName, "O_V0225")
                     EndInvestorNameTypes = SchemaManager.GetClassificationValueList(currentSchemaFileName, "O_V0EIT")
                     ' Uses the same classification as EndInvestorIdTypes, so the end investor and
@@ -184,15 +184,15 @@ Public Class HPI
                         myWorksheets(theSheetIndex).Cells(iRowIndex + 1, iCurrentRowIndex) = BuyCurrencys(iRowIndex)
                     Next
                 Catch ex As Exception
-
+                    Throw
                 End Try
 
 
                 ' Hide the list value columns
                 For columnIndex As Integer = startColumn - 1 To iCurrentRowIndex
                     ' Hides column 49 through the last list column, which is 58 when all nine
-                    ' lists were written. Fewer columns are hidden if the block above stopped
-                    ' early.
+                    ' lists were written. A failure in the block above skips this step, since
+                    ' the error is passed on.
                     myWorksheets(theSheetIndex).Columns(columnIndex).Hidden = True
                 Next
                 ' Back to column 50. The validations below step through the columns in the same
@@ -1324,15 +1324,16 @@ Public Class HPI
         ' backslash added above keeps the two parts from running together.
         xsdPath = schemaDir & Globals.ThisWorkbook.tempDataFileName & ".xsd"
 
-        Dim objXmlSchemaValidation As Xml.XmlReader = Xml.XmlReader.Create(xsdPath)
+        Using objXmlSchemaValidation As Xml.XmlReader = Xml.XmlReader.Create(xsdPath)
 
-        'Create Instance Of XmlDocument Class and load the XML file into it
-        Dim objXmlDocument As New Xml.XmlDocument
-        objXmlDocument.LoadXml(strXML)
-        'Add the schema into the schemas collection
-        objXmlDocument.Schemas.Add("", objXmlSchemaValidation)
-        'Call the Validate method of xmlDocument
-        objXmlDocument.Validate(AddressOf ValidationEventHandler)
+            'Create Instance Of XmlDocument Class and load the XML file into it
+            Dim objXmlDocument As New Xml.XmlDocument
+            objXmlDocument.LoadXml(strXML)
+            'Add the schema into the schemas collection
+            objXmlDocument.Schemas.Add("", objXmlSchemaValidation)
+            'Call the Validate method of xmlDocument
+            objXmlDocument.Validate(AddressOf ValidationEventHandler)
+        End Using
     End Sub
 
     ''' <summary>
@@ -1507,11 +1508,10 @@ Public Class HPI
 
                 'Check the Exchange rate must be More thant 0
                 Try
-                    ' VB And does not short-circuit, so Convert.ToInt32 runs even for an empty
-                    ' rate. That case, and any rate it cannot parse as a whole number such as 0.5,
-                    ' throws into the empty Catch and adds no error. Only whole numbers such as 0
-                    ' or -2 are reported.
-                    If lfIdHeaderExchangeRate <> "" And System.Convert.ToInt32(lfIdHeaderExchangeRate) <= 0 Then
+                    ' AndAlso skips the conversion for an empty rate. A rate that cannot be parsed
+                    ' as a number throws into the empty Catch and adds no error. Any number at or
+                    ' below 0, such as 0, -0.5 or -2, is reported.
+                    If lfIdHeaderExchangeRate <> "" AndAlso System.Convert.ToDecimal(lfIdHeaderExchangeRate) <= 0 Then
                         customValidationErrors = customValidationErrors & SystemConstant.RowSeparator & iCurrentRow.ToString & SystemConstant.ColumnSeparator & "Exchange Rate Must be More than 0."
                     End If
                 Catch
@@ -1553,13 +1553,13 @@ Public Class HPI
 
         Try
             Dim validationException As Xml.Schema.XmlSchemaValidationException = e.Exception
-            ' If anything in this method throws, for instance a source node that is not an
-            ' XmlElement or has no element parent, the error is dropped. The outer Catch is empty
-            ' and nothing is appended.
-            Dim xmlSourceObject As Xml.XmlElement = validationException.SourceObject
+            ' If anything in this method throws, the error is dropped. The outer Catch is empty
+            ' and nothing is appended. A source node with no element parent, such as an attribute
+            ' or the root element, gets an empty parent text.
+            Dim xmlSourceObject As Xml.XmlNode = validationException.SourceObject
             Dim sourceObject As String = xmlSourceObject.OuterXml
-            Dim parentNode As Xml.XmlElement = xmlSourceObject.ParentNode
-            Dim parentXmlSrc As String = parentNode.OuterXml
+            Dim parentNode As Xml.XmlElement = TryCast(xmlSourceObject.ParentNode, Xml.XmlElement)
+            Dim parentXmlSrc As String = If(parentNode Is Nothing, "", parentNode.OuterXml)
             Dim lineNumber As String = ""
 
             'Getting lineNumber from attribute value on xml content or row element
