@@ -735,12 +735,13 @@ Public Class ISR
             schemaDirectory = schemaDirectory + "\"
         End If
         xsdPath = schemaDirectory + Globals.ThisWorkbook.tempDataFileName + ".xsd"
-        Dim xmlReader As XmlReader = XmlReader.Create(xsdPath)
-        Dim xmlDocument As New XmlDocument
+        Using xmlReader As XmlReader = XmlReader.Create(xsdPath)
+            Dim xmlDocument As New XmlDocument
 
-        xmlDocument.LoadXml(strXML)
-        xmlDocument.Schemas.Add("", xmlReader)
-        xmlDocument.Validate(AddressOf ValidationEventHandler)
+            xmlDocument.LoadXml(strXML)
+            xmlDocument.Schemas.Add("", xmlReader)
+            xmlDocument.Validate(AddressOf ValidationEventHandler)
+        End Using
     End Sub
 
     ''' <summary>
@@ -786,14 +787,14 @@ Public Class ISR
     ''' gives rows 1 to 5.
     ''' </summary>
     Public Shared Sub ValidationEventHandler(ByVal sender As Object, ByVal e As System.Xml.Schema.ValidationEventArgs)
-        ' Errors whose source is not an element with an element parent throw inside this block and
-        ' are not recorded.
+        ' Errors whose source is not an XML node throw inside this block and are not recorded.
         Try
             Dim ex As XmlSchemaValidationException = DirectCast(e.Exception, XmlSchemaValidationException)
-            Dim currentNode As XmlElement = ex.SourceObject
+            Dim currentNode As XmlNode = DirectCast(ex.SourceObject, XmlNode)
             Dim currentNodeInnerText As String = currentNode.OuterXml
-            Dim parentNode As XmlElement = currentNode.ParentNode
-            Dim parentNodeInnerText As String = parentNode.OuterXml
+            Dim parentNode As XmlNode = currentNode.ParentNode
+            Dim parentNodeInnerText As String = ""
+            If TypeOf parentNode Is XmlElement Then parentNodeInnerText = parentNode.OuterXml
             Dim sPosition As String = ""
 
             If parentNodeInnerText.IndexOf("LineNo") <> 0 Then
