@@ -895,9 +895,9 @@ Public Class MPI
                                             StringUtility.nullToEmptyString(txtRows.cells(9).ToString())
 
 
-                    ' On the first row both previous keys are still empty, so this branch
-                    ' opens the first group at counters 0, 0, 0.
-                    If (tmpEndInvestorGroupKey + tmpFundGroupKey = "") Then
+                    ' On the first row no group exists yet, so this branch opens the first
+                    ' group at counters 0, 0, 0.
+                    If IsNothing(tmpContentRecordGroup(0)) Then
 
                         tmpContentRecordGroup(tmpContentRecordGroupCounter) = New ClsMPI.DF_MPIContentRecordGroup
                         With tmpContentRecordGroup(tmpContentRecordGroupCounter)
@@ -1241,11 +1241,15 @@ Public Class MPI
         xsdPath = xsdDir & Globals.ThisWorkbook.tempDataFileName & ".xsd"
         Dim schemaReader As XmlReader = XmlReader.Create(xsdPath)
         Dim document As XmlDocument = New XmlDocument()
-        ' With no resolver, LoadXml does not fetch external DTDs or entities referenced in
-        ' strXML.
-        document.XmlResolver = Nothing
-        document.LoadXml(strXML)
-        document.Schemas.Add("", schemaReader)
+        Try
+            ' With no resolver, LoadXml does not fetch external DTDs or entities referenced in
+            ' strXML.
+            document.XmlResolver = Nothing
+            document.LoadXml(strXML)
+            document.Schemas.Add("", schemaReader)
+        Finally
+            schemaReader.Close()
+        End Try
         Dim eventHandler As ValidationEventHandler = New ValidationEventHandler(AddressOf ValidationEventHandler)
         ' Because a handler is passed, this returns normally even for an invalid document; the
         ' errors are only in schemaValidationErrors.
@@ -1444,9 +1448,9 @@ Public Class MPI
         Try
 
             Dim ex As XmlSchemaValidationException = e.Exception
-            Dim elem As XmlElement = DirectCast(ex.SourceObject, XmlElement)
+            Dim elem As XmlNode = DirectCast(ex.SourceObject, XmlNode)
             Dim childXmlContent As String = elem.OuterXml
-            Dim parentXmlContent As String = DirectCast(elem.ParentNode, XmlElement).OuterXml
+            Dim parentXmlContent As String = If(TypeOf elem.ParentNode Is XmlElement, elem.ParentNode.OuterXml, "")
             Dim rowNumber As String = ""
 
             ' IndexOf returns −1 when the parent has no LineNo, and −1 also passes this test.
