@@ -1256,10 +1256,14 @@ Public Class OBTAFEN
         ' The schema path is always built from the schema directory and tempDataFileName.
         xsdPath = schemaDirectory + Globals.ThisWorkbook.tempDataFileName + ".xsd"
         schemaReader = XmlReader.Create(xsdPath)
-        xmlDoc = New XmlDocument
-        xmlDoc.LoadXml(strXML)
-        ' An empty target namespace makes the set use the schema's own targetNamespace.
-        xmlDoc.Schemas.Add("", schemaReader)
+        Try
+            xmlDoc = New XmlDocument
+            xmlDoc.LoadXml(strXML)
+            ' An empty target namespace makes the set use the schema's own targetNamespace.
+            xmlDoc.Schemas.Add("", schemaReader)
+        Finally
+            schemaReader.Close()
+        End Try
 
         xmlDoc.Validate(AddressOf ValidationEventHandler)
 
@@ -1403,13 +1407,13 @@ Public Class OBTAFEN
         Try
             Dim xsverror = CType(e.Exception, XmlSchemaValidationException)
 
-            ' The failing node is cast to XmlElement and so is its parent. When the node is not an
-            ' element, or its parent is the document itself (the root element), the cast throws.
-            ' The outer catch then drops the message, so nothing reaches schemaValidationErrors.
-            Dim xdoc = CType(xsverror.SourceObject, XmlElement)
+            ' The failing node may be an element or an attribute. When it has no parent element
+            ' (an attribute, or the root element), the parent text is empty and the header-name
+            ' fallback below gives the row.
+            Dim xdoc = CType(xsverror.SourceObject, XmlNode)
             Dim currentNodeValue = xdoc.OuterXml 'current bad node 
-            Dim xParentNode = CType(xdoc.ParentNode, XmlElement)
-            Dim parentNodeValue = xParentNode.OuterXml 'parent of bad node 
+            Dim xParentNode = TryCast(xdoc.ParentNode, XmlElement)
+            Dim parentNodeValue = If(xParentNode Is Nothing, "", xParentNode.OuterXml) 'parent of bad node 
 
             Dim currentLineNumberString As String = ""
 
