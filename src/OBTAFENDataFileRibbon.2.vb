@@ -80,6 +80,7 @@ Partial Public Class OBTAFENDataFileRibbon
                 MessageBox.Show(ex.Message, "Error!", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
         Catch ex As Exception
+            MessageBox.Show(ex.Message, "Error!", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
         End Try
     End Sub
