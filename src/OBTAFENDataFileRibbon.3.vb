@@ -13,8 +13,8 @@ Partial Public Class OBTAFENDataFileRibbon
     ''' </summary>
     Private Sub btnCreateDataFile_Click(ByVal sender As System.Object, ByVal e As Microsoft.Office.Tools.Ribbon.RibbonControlEventArgs) Handles btnCreateDataFile.Click
 
-        ' Any exception inside this block lands in the empty Catch at the end. The click then
-        ' stops at the failing step with no message, and later steps, including the save, do not
+        ' Any exception inside this block lands in the Catch at the end. The click then
+        ' stops at the failing step and shows the exception message, and later steps, including the save, do not
         ' run. Whatever status and error tabs the pane showed at that moment stay as they are.
         Try
             ' Works on whatever workbook is active in Excel, which need not be this add-in's own
@@ -27,7 +27,7 @@ Partial Public Class OBTAFENDataFileRibbon
             ' The first control in the workbook's actions pane becomes PCtrl. That control's
             ' labels, status text and error tabs are written below, so it has to be the control at
             ' index 0. If the pane holds no controls, Item(0) throws and the click ends in the
-            ' empty Catch.
+            ' Catch.
             PCtrl = xPane.Controls.Item(0)
             If Not xDoc Is Nothing Then
 
@@ -82,8 +82,8 @@ Partial Public Class OBTAFENDataFileRibbon
                                     xtemp = xMPIXmlData
                                     ' Keeps only the text before the first "<CommonHeader>". If
                                     ' GenerateXml wrote no such tag, IndexOf returns -1 and
-                                    ' Substring throws. The empty Catch at the end then stops the
-                                    ' click with no status change, no message and no save.
+                                    ' Substring throws. The Catch at the end then stops the
+                                    ' click with no status change and no save, and shows a message.
                                     xMPIXmlData = xtemp.Substring(0, xtemp.IndexOf("<CommonHeader>"))
                                     ' Appends everything from the last "</CommonHeader>" onward.
                                     ' Everything between the first opening tag and the last
@@ -106,7 +106,7 @@ Partial Public Class OBTAFENDataFileRibbon
                                     ' "<R><CommonHeader><OrganizationId>X1</OrganizationId><DataSetDate>Y2</DataSetDate></CommonHeader><DF_MPI_Header/><DF_MPI_Content/></R>",
                                     ' with line breaks and indents between the elements. Replace
                                     ' acts on every copy of the header tag.
-                                    xMPIXmlData = xMPIXmlData.Replace("<DF_" & xTempSheetName & "_Header/>", "<CommonHeader>" & vbCrLf & "    <OrganizationId>" & PCtrl.lblOrgId.Text & "</OrganizationId>" & vbCrLf & "    <DataSetDate>" & PCtrl.lblDsDate.Text & "</DataSetDate>" & vbCrLf & "</CommonHeader>" & vbCrLf & "<DF_" & xTempSheetName & "_Header/>" & vbCrLf & "<DF_" & xTempSheetName & "_Content/>")
+                                    xMPIXmlData = xMPIXmlData.Replace("<DF_" & xTempSheetName & "_Header/>", "<CommonHeader>" & vbCrLf & "    <OrganizationId>" & System.Security.SecurityElement.Escape(PCtrl.lblOrgId.Text) & "</OrganizationId>" & vbCrLf & "    <DataSetDate>" & System.Security.SecurityElement.Escape(PCtrl.lblDsDate.Text) & "</DataSetDate>" & vbCrLf & "</CommonHeader>" & vbCrLf & "<DF_" & xTempSheetName & "_Header/>" & vbCrLf & "<DF_" & xTempSheetName & "_Content/>")
                                 End If
                                 xXmlData = xMPIXmlData
                                 ' RemoveTextTimeInDate runs before both validation and saving. The
@@ -249,7 +249,7 @@ Partial Public Class OBTAFENDataFileRibbon
                                     xRPIXmlData = xtemp.Substring(0, xtemp.IndexOf("<CommonHeader>"))
                                     xRPIXmlData &= xtemp.Substring(xtemp.LastIndexOf("</CommonHeader>"))
                                     xRPIXmlData = xRPIXmlData.Replace("</CommonHeader>", "")
-                                    xRPIXmlData = xRPIXmlData.Replace("<DF_" & xTempSheetName & "_Header/>", "<CommonHeader>" & vbCrLf & "    <OrganizationId>" & PCtrl.lblOrgId.Text & "</OrganizationId>" & vbCrLf & "    <DataSetDate>" & PCtrl.lblDsDate.Text & "</DataSetDate>" & vbCrLf & "</CommonHeader>" & vbCrLf & "<DF_" & xTempSheetName & "_Header/>" & vbCrLf & "<DF_" & xTempSheetName & "_Content/>")
+                                    xRPIXmlData = xRPIXmlData.Replace("<DF_" & xTempSheetName & "_Header/>", "<CommonHeader>" & vbCrLf & "    <OrganizationId>" & System.Security.SecurityElement.Escape(PCtrl.lblOrgId.Text) & "</OrganizationId>" & vbCrLf & "    <DataSetDate>" & System.Security.SecurityElement.Escape(PCtrl.lblDsDate.Text) & "</DataSetDate>" & vbCrLf & "</CommonHeader>" & vbCrLf & "<DF_" & xTempSheetName & "_Header/>" & vbCrLf & "<DF_" & xTempSheetName & "_Content/>")
                                 End If
                                 xXmlData = xRPIXmlData
                                 xXmlData = PCtrl.RemoveTextTimeInDate(xXmlData)
@@ -358,7 +358,7 @@ Partial Public Class OBTAFENDataFileRibbon
                                     xDSRXmlData = xtemp.Substring(0, xtemp.IndexOf("<CommonHeader>"))
                                     xDSRXmlData &= xtemp.Substring(xtemp.LastIndexOf("</CommonHeader>"))
                                     xDSRXmlData = xDSRXmlData.Replace("</CommonHeader>", "")
-                                    xDSRXmlData = xDSRXmlData.Replace("<DF_" & xTempSheetName & "_Header/>", "<CommonHeader>" & vbCrLf & "    <OrganizationId>" & PCtrl.lblOrgId.Text & "</OrganizationId>" & vbCrLf & "    <DataSetDate>" & PCtrl.lblDsDate.Text & "</DataSetDate>" & vbCrLf & "</CommonHeader>" & vbCrLf & "<DF_" & xTempSheetName & "_Header/>" & vbCrLf & "<DF_" & xTempSheetName & "_Content/>")
+                                    xDSRXmlData = xDSRXmlData.Replace("<DF_" & xTempSheetName & "_Header/>", "<CommonHeader>" & vbCrLf & "    <OrganizationId>" & System.Security.SecurityElement.Escape(PCtrl.lblOrgId.Text) & "</OrganizationId>" & vbCrLf & "    <DataSetDate>" & System.Security.SecurityElement.Escape(PCtrl.lblDsDate.Text) & "</DataSetDate>" & vbCrLf & "</CommonHeader>" & vbCrLf & "<DF_" & xTempSheetName & "_Header/>" & vbCrLf & "<DF_" & xTempSheetName & "_Content/>")
                                 End If
                                 xXmlData = xDSRXmlData
                                 xXmlData = PCtrl.RemoveTextTimeInDate(xXmlData)
@@ -469,7 +469,7 @@ Partial Public Class OBTAFENDataFileRibbon
                                     xESRXmlData = xtemp.Substring(0, xtemp.IndexOf("<CommonHeader>"))
                                     xESRXmlData &= xtemp.Substring(xtemp.LastIndexOf("</CommonHeader>"))
                                     xESRXmlData = xESRXmlData.Replace("</CommonHeader>", "")
-                                    xESRXmlData = xESRXmlData.Replace("<DF_" & xTempSheetName & "_Header/>", "<CommonHeader>" & vbCrLf & "    <OrganizationId>" & PCtrl.lblOrgId.Text & "</OrganizationId>" & vbCrLf & "    <DataSetDate>" & PCtrl.lblDsDate.Text & "</DataSetDate>" & vbCrLf & "</CommonHeader>" & vbCrLf & "<DF_" & xTempSheetName & "_Header/>" & vbCrLf & "<DF_" & xTempSheetName & "_Content/>")
+                                    xESRXmlData = xESRXmlData.Replace("<DF_" & xTempSheetName & "_Header/>", "<CommonHeader>" & vbCrLf & "    <OrganizationId>" & System.Security.SecurityElement.Escape(PCtrl.lblOrgId.Text) & "</OrganizationId>" & vbCrLf & "    <DataSetDate>" & System.Security.SecurityElement.Escape(PCtrl.lblDsDate.Text) & "</DataSetDate>" & vbCrLf & "</CommonHeader>" & vbCrLf & "<DF_" & xTempSheetName & "_Header/>" & vbCrLf & "<DF_" & xTempSheetName & "_Content/>")
                                 End If
                                 xXmlData = xESRXmlData
                                 xXmlData = PCtrl.RemoveTextTimeInDate(xXmlData)
@@ -580,7 +580,7 @@ Partial Public Class OBTAFENDataFileRibbon
                                     xFFRXmlData = xtemp.Substring(0, xtemp.IndexOf("<CommonHeader>"))
                                     xFFRXmlData &= xtemp.Substring(xtemp.LastIndexOf("</CommonHeader>"))
                                     xFFRXmlData = xFFRXmlData.Replace("</CommonHeader>", "")
-                                    xFFRXmlData = xFFRXmlData.Replace("<DF_" & xTempSheetName & "_Header/>", "<CommonHeader>" & vbCrLf & "    <OrganizationId>" & PCtrl.lblOrgId.Text & "</OrganizationId>" & vbCrLf & "    <DataSetDate>" & PCtrl.lblDsDate.Text & "</DataSetDate>" & vbCrLf & "</CommonHeader>" & vbCrLf & "<DF_" & xTempSheetName & "_Header/>" & vbCrLf & "<DF_" & xTempSheetName & "_Content/>")
+                                    xFFRXmlData = xFFRXmlData.Replace("<DF_" & xTempSheetName & "_Header/>", "<CommonHeader>" & vbCrLf & "    <OrganizationId>" & System.Security.SecurityElement.Escape(PCtrl.lblOrgId.Text) & "</OrganizationId>" & vbCrLf & "    <DataSetDate>" & System.Security.SecurityElement.Escape(PCtrl.lblDsDate.Text) & "</DataSetDate>" & vbCrLf & "</CommonHeader>" & vbCrLf & "<DF_" & xTempSheetName & "_Header/>" & vbCrLf & "<DF_" & xTempSheetName & "_Content/>")
                                 End If
                                 xXmlData = xFFRXmlData
                                 xXmlData = PCtrl.RemoveTextTimeInDate(xXmlData)
@@ -692,7 +692,7 @@ Partial Public Class OBTAFENDataFileRibbon
                                     xOPIXmlData = xtemp.Substring(0, xtemp.IndexOf("<CommonHeader>"))
                                     xOPIXmlData &= xtemp.Substring(xtemp.LastIndexOf("</CommonHeader>"))
                                     xOPIXmlData = xOPIXmlData.Replace("</CommonHeader>", "")
-                                    xOPIXmlData = xOPIXmlData.Replace("<DF_" & xTempSheetName & "_Header/>", "<CommonHeader>" & vbCrLf & "    <OrganizationId>" & PCtrl.lblOrgId.Text & "</OrganizationId>" & vbCrLf & "    <DataSetDate>" & PCtrl.lblDsDate.Text & "</DataSetDate>" & vbCrLf & "</CommonHeader>" & vbCrLf & "<DF_" & xTempSheetName & "_Header/>" & vbCrLf & "<DF_" & xTempSheetName & "_Content/>")
+                                    xOPIXmlData = xOPIXmlData.Replace("<DF_" & xTempSheetName & "_Header/>", "<CommonHeader>" & vbCrLf & "    <OrganizationId>" & System.Security.SecurityElement.Escape(PCtrl.lblOrgId.Text) & "</OrganizationId>" & vbCrLf & "    <DataSetDate>" & System.Security.SecurityElement.Escape(PCtrl.lblDsDate.Text) & "</DataSetDate>" & vbCrLf & "</CommonHeader>" & vbCrLf & "<DF_" & xTempSheetName & "_Header/>" & vbCrLf & "<DF_" & xTempSheetName & "_Content/>")
                                 End If
                                 xXmlData = xOPIXmlData
                                 xXmlData = PCtrl.RemoveTextTimeInDate(xXmlData)
@@ -804,7 +804,7 @@ Partial Public Class OBTAFENDataFileRibbon
                                     xISRXmlData = xtemp.Substring(0, xtemp.IndexOf("<CommonHeader>"))
                                     xISRXmlData &= xtemp.Substring(xtemp.LastIndexOf("</CommonHeader>"))
                                     xISRXmlData = xISRXmlData.Replace("</CommonHeader>", "")
-                                    xISRXmlData = xISRXmlData.Replace("<DF_" & xTempSheetName & "_Header/>", "<CommonHeader>" & vbCrLf & "    <OrganizationId>" & PCtrl.lblOrgId.Text & "</OrganizationId>" & vbCrLf & "    <DataSetDate>" & PCtrl.lblDsDate.Text & "</DataSetDate>" & vbCrLf & "</CommonHeader>" & vbCrLf & "<DF_" & xTempSheetName & "_Header/>" & vbCrLf & "<DF_" & xTempSheetName & "_Content/>")
+                                    xISRXmlData = xISRXmlData.Replace("<DF_" & xTempSheetName & "_Header/>", "<CommonHeader>" & vbCrLf & "    <OrganizationId>" & System.Security.SecurityElement.Escape(PCtrl.lblOrgId.Text) & "</OrganizationId>" & vbCrLf & "    <DataSetDate>" & System.Security.SecurityElement.Escape(PCtrl.lblDsDate.Text) & "</DataSetDate>" & vbCrLf & "</CommonHeader>" & vbCrLf & "<DF_" & xTempSheetName & "_Header/>" & vbCrLf & "<DF_" & xTempSheetName & "_Content/>")
                                 End If
                                 xXmlData = xISRXmlData
                                 xXmlData = PCtrl.RemoveTextTimeInDate(xXmlData)
@@ -915,7 +915,7 @@ Partial Public Class OBTAFENDataFileRibbon
                                     xOBTAFENXmlData = xtemp.Substring(0, xtemp.IndexOf("<CommonHeader>"))
                                     xOBTAFENXmlData &= xtemp.Substring(xtemp.LastIndexOf("</CommonHeader>"))
                                     xOBTAFENXmlData = xOBTAFENXmlData.Replace("</CommonHeader>", "")
-                                    xOBTAFENXmlData = xOBTAFENXmlData.Replace("<DF_" & xTempSheetName & "_Header/>", "<CommonHeader>" & vbCrLf & "    <OrganizationId>" & PCtrl.lblOrgId.Text & "</OrganizationId>" & vbCrLf & "    <DataSetDate>" & PCtrl.lblDsDate.Text & "</DataSetDate>" & vbCrLf & "</CommonHeader>" & vbCrLf & "<DF_" & xTempSheetName & "_Header/>" & vbCrLf & "<DF_" & xTempSheetName & "_Content/>")
+                                    xOBTAFENXmlData = xOBTAFENXmlData.Replace("<DF_" & xTempSheetName & "_Header/>", "<CommonHeader>" & vbCrLf & "    <OrganizationId>" & System.Security.SecurityElement.Escape(PCtrl.lblOrgId.Text) & "</OrganizationId>" & vbCrLf & "    <DataSetDate>" & System.Security.SecurityElement.Escape(PCtrl.lblDsDate.Text) & "</DataSetDate>" & vbCrLf & "</CommonHeader>" & vbCrLf & "<DF_" & xTempSheetName & "_Header/>" & vbCrLf & "<DF_" & xTempSheetName & "_Content/>")
                                 End If
                                 xXmlData = xOBTAFENXmlData
                                 xXmlData = PCtrl.RemoveTextTimeInDate(xXmlData)
@@ -1023,7 +1023,7 @@ Partial Public Class OBTAFENDataFileRibbon
                                     xFCDXmlData = xtemp.Substring(0, xtemp.IndexOf("<CommonHeader>"))
                                     xFCDXmlData &= xtemp.Substring(xtemp.LastIndexOf("</CommonHeader>"))
                                     xFCDXmlData = xFCDXmlData.Replace("</CommonHeader>", "")
-                                    xFCDXmlData = xFCDXmlData.Replace("<DF_" & xTempSheetName & "_Header/>", "<CommonHeader>" & vbCrLf & "    <OrganizationId>" & PCtrl.lblOrgId.Text & "</OrganizationId>" & vbCrLf & "    <DataSetDate>" & PCtrl.lblDsDate.Text & "</DataSetDate>" & vbCrLf & "</CommonHeader>" & vbCrLf & "<DF_" & xTempSheetName & "_Header/>" & vbCrLf & "<DF_" & xTempSheetName & "_Content/>")
+                                    xFCDXmlData = xFCDXmlData.Replace("<DF_" & xTempSheetName & "_Header/>", "<CommonHeader>" & vbCrLf & "    <OrganizationId>" & System.Security.SecurityElement.Escape(PCtrl.lblOrgId.Text) & "</OrganizationId>" & vbCrLf & "    <DataSetDate>" & System.Security.SecurityElement.Escape(PCtrl.lblDsDate.Text) & "</DataSetDate>" & vbCrLf & "</CommonHeader>" & vbCrLf & "<DF_" & xTempSheetName & "_Header/>" & vbCrLf & "<DF_" & xTempSheetName & "_Content/>")
                                 End If
                                 xXmlData = xFCDXmlData
                                 xXmlData = PCtrl.RemoveTextTimeInDate(xXmlData)
@@ -1132,7 +1132,7 @@ Partial Public Class OBTAFENDataFileRibbon
                                     xHPIXmlData = xtemp.Substring(0, xtemp.IndexOf("<CommonHeader>"))
                                     xHPIXmlData &= xtemp.Substring(xtemp.LastIndexOf("</CommonHeader>"))
                                     xHPIXmlData = xHPIXmlData.Replace("</CommonHeader>", "")
-                                    xHPIXmlData = xHPIXmlData.Replace("<DF_" & xTempSheetName & "_Header/>", "<CommonHeader>" & vbCrLf & "    <OrganizationId>" & PCtrl.lblOrgId.Text & "</OrganizationId>" & vbCrLf & "    <DataSetDate>" & PCtrl.lblDsDate.Text & "</DataSetDate>" & vbCrLf & "</CommonHeader>" & vbCrLf & "<DF_" & xTempSheetName & "_Header/>" & vbCrLf & "<DF_" & xTempSheetName & "_Content/>")
+                                    xHPIXmlData = xHPIXmlData.Replace("<DF_" & xTempSheetName & "_Header/>", "<CommonHeader>" & vbCrLf & "    <OrganizationId>" & System.Security.SecurityElement.Escape(PCtrl.lblOrgId.Text) & "</OrganizationId>" & vbCrLf & "    <DataSetDate>" & System.Security.SecurityElement.Escape(PCtrl.lblDsDate.Text) & "</DataSetDate>" & vbCrLf & "</CommonHeader>" & vbCrLf & "<DF_" & xTempSheetName & "_Header/>" & vbCrLf & "<DF_" & xTempSheetName & "_Content/>")
                                 End If
                                 xXmlData = xHPIXmlData
                                 xXmlData = PCtrl.RemoveTextTimeInDate(xXmlData)
@@ -1231,6 +1231,7 @@ Partial Public Class OBTAFENDataFileRibbon
 
             End If
         Catch ex As Exception
+            MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
