@@ -571,9 +571,8 @@ Public Class OPI
                     ' the current record group. The same role with a different investor starts a
                     ' new investor inside the group. Otherwise the row becomes another fund of the
                     ' current investor. Roles A, A, B, A give three record groups, not two. This
-                    ' condition is true on the first row, and also after any row whose role and
-                    ' investor cells were all blank.
-                    If (currentOpi & currentInvestor = "") Then
+                    ' condition is true only on the first row.
+                    If IsNothing(DF_OPIContentRecordGroupArray(opiIndex)) Then
                         DF_OPIContentRecordGroupArray(opiIndex) = New ClsOPI.DF_OPIContentRecordGroup
                         With DF_OPIContentRecordGroupArray(opiIndex)
                             .ProviderRoleAndResponsibility = StringUtility.nullToEmptyString(R.cells(5).ToString)
@@ -838,18 +837,19 @@ Public Class OPI
         ' tempDataFileName and .xsd, with a trailing backslash added to the directory when it
         ' lacks one.
         xsdPath = SchemaDirectory + Globals.ThisWorkbook.tempDataFileName + ".xsd"
-        Dim xnr As XmlReader = XmlReader.Create(xsdPath)
-        Dim doc As New XmlDocument()
-        ' With no resolver, loading the generated XML does not fetch external entities or DTDs.
-        doc.XmlResolver = Nothing
-        doc.LoadXml(strXML)
-        ' With an empty target namespace, the XSD is accepted only if it declares no
-        ' targetNamespace, matching the unqualified XML built by GenerateXml.
-        doc.Schemas.Add("", xnr)
-        ' Because a handler is supplied, Validate reports every schema error through
-        ' ValidationEventHandler instead of throwing on the first one, so all errors are collected
-        ' in one pass.
-        doc.Validate(AddressOf ValidationEventHandler)
+        Using xnr As XmlReader = XmlReader.Create(xsdPath)
+            Dim doc As New XmlDocument()
+            ' With no resolver, loading the generated XML does not fetch external entities or DTDs.
+            doc.XmlResolver = Nothing
+            doc.LoadXml(strXML)
+            ' With an empty target namespace, the XSD is accepted only if it declares no
+            ' targetNamespace, matching the unqualified XML built by GenerateXml.
+            doc.Schemas.Add("", xnr)
+            ' Because a handler is supplied, Validate reports every schema error through
+            ' ValidationEventHandler instead of throwing on the first one, so all errors are collected
+            ' in one pass.
+            doc.Validate(AddressOf ValidationEventHandler)
+        End Using
     End Sub
     ''' <summary>
     ''' Findings are appended to the shared customValidationErrors, and this method never clears it.
@@ -983,15 +983,15 @@ Public Class OPI
         Dim contentHeaderRow As Integer = 0
         Dim lineNumber As String
         Try
-            ' When an XmlDocument is validated, SourceObject is the node that failed. A source
-            ' that is not an element, such as an attribute, makes the CType to XmlElement throw.
-            ' The outer empty Catch then drops that error without recording it.
+            ' When an XmlDocument is validated, SourceObject is the node that failed. A node whose
+            ' parent is not an element, such as an attribute or the root element, gets an empty
+            ' parent text.
             Dim exceptionData As XmlSchemaValidationException = CType(e.Exception, XmlSchemaValidationException)
-            Dim sourceData As XmlElement = (CType(exceptionData.SourceObject, XmlElement))
+            Dim sourceData As XmlNode = (CType(exceptionData.SourceObject, XmlNode))
             Dim sourceOuterXml As String = sourceData.OuterXml
 
-            Dim parentSourceData As XmlElement = CType(sourceData.ParentNode, XmlElement)
-            Dim parentSourceOuterXml As String = parentSourceData.OuterXml
+            Dim parentSourceData As XmlNode = sourceData.ParentNode
+            Dim parentSourceOuterXml As String = If(TypeOf parentSourceData Is XmlElement, parentSourceData.OuterXml, "")
             lineNumber = ""
             Dim subLeftBeginLine As String
             Dim completeLineNumber As String
