@@ -753,12 +753,11 @@ Public Class PaneCtrl
                 Do
                     lColIndex = lColIndex + 1
 
-                    ' An empty header cell gives Nothing, so ToUpper throws and the catch returns
-                    ' 0. A blank header in row 7 before the wanted column therefore ends the
-                    ' search.
+                    ' An empty header cell gives Nothing. It is skipped and the search goes on to
+                    ' the next column.
                     lCurrentHeaderText = xlWorkSheets(sheetIndex).cells(7, lColIndex).Value
 
-                    If lCurrentHeaderText.ToUpper().Replace(" ", "") = errorColumnName.ToUpper().Replace(" ", "") Then
+                    If lCurrentHeaderText IsNot Nothing AndAlso lCurrentHeaderText.ToUpper().Replace(" ", "") = errorColumnName.ToUpper().Replace(" ", "") Then
                         Return lColIndex
                     End If
 
