@@ -963,16 +963,17 @@ Public Class RPI
         ' missing.
         xsdPath = _SchemaDirectory & Globals.ThisWorkbook.tempDataFileName & ".xsd"
 
-        Dim xsdReader As XmlReader = XmlReader.Create(xsdPath)
-        Dim xmlDoc As New XmlDocument()
-        xmlDoc.LoadXml(strXML)
+        Using xsdReader As XmlReader = XmlReader.Create(xsdPath)
+            Dim xmlDoc As New XmlDocument()
+            xmlDoc.LoadXml(strXML)
 
-        ' The empty string is the target namespace the schema is registered under, so the .xsd
-        ' itself must declare none for it to be accepted.
-        xmlDoc.Schemas.Add("", xsdReader)
-        ' With a handler passed, schema errors go to ValidationEventHandler one by one instead
-        ' of raising, so all of them are collected in a single pass.
-        xmlDoc.Validate(AddressOf ValidationEventHandler)
+            ' The empty string is the target namespace the schema is registered under, so the .xsd
+            ' itself must declare none for it to be accepted.
+            xmlDoc.Schemas.Add("", xsdReader)
+            ' With a handler passed, schema errors go to ValidationEventHandler one by one instead
+            ' of raising, so all of them are collected in a single pass.
+            xmlDoc.Validate(AddressOf ValidationEventHandler)
+        End Using
     End Sub
 
     ''' <summary>
@@ -1083,11 +1084,11 @@ Public Class RPI
 
                 Try
                     ' VB And evaluates both sides, so an empty amount also reaches
-                    ' Convert.ToInt32 and throws; the empty catch is what keeps an empty
-                    ' amount free of errors. Only whole numbers in Int32 range are judged. "0"
-                    ' and "-5" are reported, while "12.50", "1,000" and "3000000000" throw and
-                    ' pass without an entry.
-                    If (CumulativeInterestIncomeAmount <> "") And (Convert.ToInt32(CumulativeInterestIncomeAmount) <= 0) Then
+                    ' Convert.ToDecimal and throws; the empty catch is what keeps an empty
+                    ' amount free of errors. Only values readable as decimals are judged. "0",
+                    ' "-5" and "-12.50" are reported, while text that is not a number throws
+                    ' and passes without an entry.
+                    If (CumulativeInterestIncomeAmount <> "") And (Convert.ToDecimal(CumulativeInterestIncomeAmount) <= 0) Then
                         customValidationErrors = customValidationErrors & SystemConstant.RowSeparator & startTransferRow.ToString() & SystemConstant.ColumnSeparator & "Cumulative Interest Income Amount Must be More than 0."
                     End If
                 Catch ex As Exception
@@ -1097,7 +1098,7 @@ Public Class RPI
                 Try
                     ' Same rule, and the same cases pass without an entry, as for the interest
                     ' amount above.
-                    If (CumulativeDividendAmount <> "") And (Convert.ToInt32(CumulativeDividendAmount) <= 0) Then
+                    If (CumulativeDividendAmount <> "") And (Convert.ToDecimal(CumulativeDividendAmount) <= 0) Then
                         customValidationErrors = customValidationErrors & SystemConstant.RowSeparator & startTransferRow.ToString() & SystemConstant.ColumnSeparator & "Cumulative Dividend Amount Must be More than 0."
                     End If
                 Catch ex As Exception
@@ -1119,10 +1120,10 @@ Public Class RPI
 
         Try
             Dim xe As XmlSchemaValidationException = e.Exception
-            Dim SourceXMLDocument As XmlElement = DirectCast(xe.SourceObject, XmlElement)
+            Dim SourceXMLDocument As XmlNode = DirectCast(xe.SourceObject, XmlNode)
             Dim strSourceErrorXML As String = SourceXMLDocument.OuterXml
-            Dim ParentXMLDocument As XmlElement = DirectCast(SourceXMLDocument.ParentNode, XmlElement)
-            Dim strParentErrorXML As String = ParentXMLDocument.OuterXml
+            Dim ParentXMLDocument As XmlNode = SourceXMLDocument.ParentNode
+            Dim strParentErrorXML As String = If(TypeOf ParentXMLDocument Is XmlElement, ParentXMLDocument.OuterXml, "")
             detailRowNumber = ""
 
             'First, get the row number by the following script
