@@ -32,7 +32,7 @@ Public Class TextRow
 
         If Not cells Is Nothing And Not pTextRow Is Nothing Then
             If cells.Length = pTextRow.cells.Length Then
-                For index = 0 To cells.Count - 2
+                For index = 0 To cells.Count - 1
                     If cells(index).Trim <> pTextRow.cells(index).Trim Then
                         isDuplicateStatus = False
                         Exit For
@@ -99,6 +99,10 @@ Public Class SchemaManager
             fstream = Nothing
         Catch ex As Exception
             Throw ex
+        Finally
+            If Not fstream Is Nothing Then
+                fstream.Close()
+            End If
         End Try
     End Sub
 
@@ -182,7 +186,7 @@ Public Class SchemaManager
         ' A file with no SCHEMAVERSION text throws instead of returning an empty version.
         If Not stringContainingValueOfWord.Trim() = "" Then
             Dim positionOfVersion = stringContainingValueOfWord.Trim.ToUpper.IndexOf("SCHEMAVERSION")
-            stringContainingValueOfWord = stringContainingValueOfWord.Substring(positionOfVersion)
+            stringContainingValueOfWord = stringContainingValueOfWord.Trim.Substring(positionOfVersion)
 
             Dim startGetSchemaVersion As Boolean = False
             Dim currentIndex As Integer = 0
@@ -265,7 +269,7 @@ Public Class SchemaManager
                     End If
 
                     If startReadClassification Then
-                        If currentLineToUpper.IndexOf("ENUMERATION") <> -1 Then
+                        If currentLineToUpper.IndexOf("ENUMERATION") <> -1 And currentLineToUpper.IndexOf("VALUE") <> -1 Then
                             Dim currentLineValue = ""
                             Dim valueOnly = ""
                             Dim fullDescription = ""
@@ -315,6 +319,10 @@ Public Class SchemaManager
             stream.Close()
         Catch ex As Exception
             Throw ex
+        Finally
+            If Not stream Is Nothing Then
+                stream.Close()
+            End If
         End Try
 
         If Not IsNothing(outputString) And Not outputString.Trim() = "" Then
@@ -353,8 +361,6 @@ Public Class SchemaManager
         Next
 
         Try
-            returnValue = nodeList.Item(0).Attributes.Item(3).InnerText
-
             If returnValue.Trim() = "" Then
                 Throw New Exception("Schema Version NOT Specified")
             End If
@@ -390,8 +396,6 @@ Public Class SchemaManager
         Next
 
         Try
-            returnValue = nodeList.Item(0).Attributes.Item(3).InnerText
-
             If returnValue.Trim() = "" Then
                 Throw New Exception("Schema Version NOT Specified")
             End If
