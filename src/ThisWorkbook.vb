@@ -118,8 +118,8 @@ Partial Public Class ThisWorkbook
 
     ''' <summary>
     ''' This prompts only when the tracked sheet is not empty and differs from the active sheet.
-    ''' Declining the prompt or the dialog writes nothing. Every exception is swallowed, so a failed
-    ''' save ends silently.
+    ''' Declining the prompt or the dialog writes nothing. Any exception is shown to the user in a
+    ''' message box.
     ''' </summary>
     Private Sub SaveDataFile()
         Try
@@ -175,7 +175,7 @@ Partial Public Class ThisWorkbook
             End If
 
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, "Error @Workbook", MessageBoxButtons.OK, MessageBoxIcon.Warning)
 
         End Try
 
