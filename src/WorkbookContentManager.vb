@@ -513,7 +513,7 @@ Public Class WorkbookContentManager
                     ' equal it, ignoring case and surrounding spaces.
                     sheetCode = SchemaManager.GetAttributeValue(pTempDataFileName, "schemaVersion", "fixed")
                     iSheetIndex = GetSheetIndexByName(wbActive, Globals.ThisWorkbook.currentSheetName)
-                    columnLineStrList = Get_Pipe(totalColumnCount)
+                    columnLineStrList = Get_Pipe(totalColumnCount - 1)
 
                     If IOUtility.File_Exists(pFilePath) Then
                         lineArray = IOUtility.File_ReadLineByLine(pFilePath)
