@@ -28,7 +28,7 @@ Public Class fmUpdateSchema
             ' outdated. Opening by button always shows it.
             If updateStatusByButton = False Then
                 If IsNothing(lastCheck) = False Then
-                    If currentDate - lastCheckDate >= 1 Then
+                    If currentDate - lastCheckDate >= 0 Then
                         If StatusUpdate = True Then
                             Me.Show()
                         End If
@@ -60,7 +60,11 @@ Public Class fmUpdateSchema
             If System.IO.File.Exists(sConfigFile) Then
                 objDom = New XmlDocument
                 objfs = New FileStream(sConfigFile, FileMode.Open, FileAccess.Read)
-                objDom.Load(objfs)
+                Try
+                    objDom.Load(objfs)
+                Finally
+                    objfs.Close()
+                End Try
                 Dim mylist As XmlNodeList = objDom.GetElementsByTagName("BelviRex.MySettings")
                 ' Only the first settings element is used. An empty value keeps the current
                 ' setting.
@@ -128,9 +132,9 @@ Public Class fmUpdateSchema
                     ' Each database name is matched after uppercasing and removing every "DF". The
                     ' list order sets the row order. Names matching no entry get no row.
                     If itm = SchemaName.ToUpper.Replace("DF", "") Then
-                        ' Only digits are compared, e.g. "1.2.3" gives 123. A schema missing
+                        ' Each dot-separated part is compared by its digits. A schema missing
                         ' locally has an empty version, giving -1, so it counts as outdated.
-                        If getIntInString(SchemaVer_Your) < getIntInString(SchemaVer_BOT) Then
+                        If isVersionLower(SchemaVer_Your, SchemaVer_BOT) Then
                             IsNeedUpDateStatus = True
                             StatusUpdate = True
                         Else
@@ -184,6 +188,18 @@ Public Class fmUpdateSchema
             ' This covers an empty string and more digits than Int32 holds.
             Return -1
         End Try
+    End Function
+    Private Function isVersionLower(ByVal pYour As String, ByVal pBot As String) As Boolean
+        Dim partsYour() As String = pYour.Split("."c)
+        Dim partsBot() As String = pBot.Split("."c)
+        For i As Integer = 0 To Math.Max(partsYour.Length, partsBot.Length) - 1
+            Dim numYour As Integer = If(i < partsYour.Length, getIntInString(partsYour(i)), 0)
+            Dim numBot As Integer = If(i < partsBot.Length, getIntInString(partsBot(i)), 0)
+            If numYour <> numBot Then
+                Return numYour < numBot
+            End If
+        Next
+        Return False
     End Function
     Public Function getSchemaVersion_Your(ByVal pSchemaName As String) As String
         Dim result As String = ""
