@@ -40,8 +40,8 @@ Public Class FCD
     ''' Lays out the active sheet in this order: header values in B1:B3, a text-formatted
     ''' Organization Id and Data Set Date in B4:B5, code lists in hidden columns from 50 on,
     ''' drop-downs on the coded columns, column titles on the content header row, and the row locks.
-    ''' Errors in the list block are swallowed. Any other error is shown in a message box, not
-    ''' thrown.
+    ''' Errors in the list block are shown in a message box and the layout goes on. Any other error
+    ''' is shown in a message box, not thrown.
     ''' </summary>
     Public Shared Sub RenderTemplate()
 
@@ -343,6 +343,7 @@ Public Class FCD
                     CurrencyId.ColumnWidth = 20
 
                 Catch ex As Exception
+                    MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End Try
 
                 Dim locknRange As Integer

@@ -275,6 +275,7 @@ Public Class FFR
                         .ColumnWidth = 20
                     End With
                 Catch ex As Exception
+                    MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 
                 End Try
 

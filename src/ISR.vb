@@ -159,6 +159,7 @@ Public Class ISR
                     validationColumn.ColumnWidth = 20
 
                 Catch ex As Exception
+                    MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 
                 End Try
 

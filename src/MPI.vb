@@ -226,6 +226,7 @@ Public Class MPI
                     activeColumn.ColumnWidth = 20
 
                 Catch ex As Exception
+                    MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 
                 End Try
 

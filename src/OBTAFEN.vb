@@ -268,6 +268,7 @@ Public Class OBTAFEN
                     End With
                     securitiesObligationColumn.ColumnWidth = 20
                 Catch ex As Exception
+                    MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 
                 End Try
 

@@ -145,6 +145,7 @@ Public Class OPI
                     myRange.Validation.Add(Type:=Microsoft.Office.Interop.Excel.XlDVType.xlValidateList, AlertStyle:=Microsoft.Office.Interop.Excel.XlDVAlertStyle.xlValidAlertStop, Operator:=Microsoft.Office.Interop.Excel.XlFormatConditionOperator.xlBetween, Formula1:="=$" + WorkbookContentManager.ColumnIndexToColumnLetter(startRow) + "$1:$" + WorkbookContentManager.ColumnIndexToColumnLetter(startRow) + "$" & FundType.Length.ToString & "")
                     myRange.ColumnWidth = 20
                 Catch ex As Exception
+                    MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End Try
                 ' Runs after the whole-column validations so the drop-downs are removed again from
                 ' rows 1 to 6, letting the header values be typed freely.

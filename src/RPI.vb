@@ -199,6 +199,7 @@ Public Class RPI
                     activeSheets(_sheetIndex).columns(11).ColumnWidth = 20
                 Catch ex As Exception
                     'Unable to set validation
+                    MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End Try
 
                 ' The whole-column validations above also reach rows 1 to 6. Clearing that
