@@ -893,14 +893,14 @@ Public Class HPI
 
 
                     'confirm whether group of end investor details record had changed
-                    If (tempPrrHeaderProviderRoleAndResponsibility + tempEITHeaderEndInvestorIdCode = "") Then 'starting first end investor section 
+                    If IsNothing(contentRecordGroupArr(0)) Then 'starting first end investor section 
 
                         'setting up record level details for the new end investor initial section
                         contentRecordGroupArr(countAnyRecord) = New BelviRex.ClsHPI.DF_HPIContentRecordGroup
-                        ' This branch runs when both remembered keys are empty, which is the case
-                        ' for the first row. The group holds references to endInvestorDetails and
-                        ' dataGroupDetail, not copies, so rows added later into the same arrays
-                        ' show up here until a ReDim replaces them.
+                        ' This branch runs for the first row only, while no group exists yet. The
+                        ' group holds references to endInvestorDetails and dataGroupDetail, not
+                        ' copies, so rows added later into the same arrays show up here until a
+                        ' ReDim replaces them.
                         With contentRecordGroupArr(countAnyRecord)
                             .ProviderRoleAndResponsibility = StringUtility.nullToEmptyString(dataRow.cells(5).ToString())
 

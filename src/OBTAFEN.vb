@@ -886,7 +886,7 @@ Public Class OBTAFEN
                                         StringUtility.nullToEmptyString(textRow.cells(9).ToString)
 
                     'first row: create the first group
-                    If ((typeDetail_Previous & groupDetail_Previous = "")) Then
+                    If IsNothing(contentGroups(0)) Then
 
                         contentGroups(sub1) = New ClsOBTAFEN.DF_OBTAFENContentRecordGroup
                         With contentGroups(sub1)

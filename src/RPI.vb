@@ -649,10 +649,9 @@ Public Class RPI
                     ' entry even when the Id repeats.
                     _tempEndInvestorId = StringUtility.nullToEmptyString(textRow.cells(6).ToString) & StringUtility.nullToEmptyString(textRow.cells(7).ToString) & StringUtility.nullToEmptyString(textRow.cells(8).ToString) & StringUtility.nullToEmptyString(textRow.cells(9).ToString)
 
-                    ' This branch is taken whenever the previous row left both keys empty,
-                    ' which always holds for the first row. It fills slot
-                    ' _RPIContentRecordGroupCounter without advancing the counter.
-                    If _ProviderRoleAndResponsibility + _EndInvestorId = "" Then
+                    ' This branch is taken for the first row only, while no group exists yet.
+                    ' It fills slot _RPIContentRecordGroupCounter without advancing the counter.
+                    If IsNothing(RPIContentRecordGroup(0)) Then
                         'First Loop
                         RPIContentRecordGroup(_RPIContentRecordGroupCounter) = New DF_RPIContentRecordGroup
                         With RPIContentRecordGroup(_RPIContentRecordGroupCounter)
