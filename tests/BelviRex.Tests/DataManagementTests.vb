@@ -40,6 +40,11 @@ Public Class DataManagementTests
             Assert.Equal("XML Data File NOT Conform with XML Schema", t.Pane.lblStatus.Text)
             Dim rows = SchemaErrorRows(t)
             Assert.Contains(rows, Function(r) CStr(r.Cells(0).Value) = sample.BadRow.ToString() AndAlso CStr(r.Cells(2).Value).StartsWith("<" & sample.BadElement))
+
+            ' A wrong schema version in B3 breaks the fixed attribute of the root element.
+            t.Sheet(type).Cells(3, 2).Value = "ALL 9.9"
+            t.Click("btnValidation")
+            Assert.Contains(SchemaErrorRows(t), Function(r) CStr(r.Cells(0).Value) = "3" AndAlso CStr(r.Cells(2).Value).StartsWith("schemaVersion="))
             Assert.Empty(t.Dialogs)
         End Using
     End Sub

@@ -104,7 +104,7 @@ Public Class FCDTests
             ReportChecks.Layout(t, Sample, rowsIn)
             Dim doc = ReportChecks.Load(FCD.GenerateXml(Rows(t)))
             ReportChecks.AssertHeader(t, "FCD", doc)
-            Assert.Equal({"0703600004: INV001(8,9) INV002(10,11)", "0703600005: INV002(12,13)", "0703600004: INV002(14)"}, ReportChecks.Groups(doc))
+            Assert.Equal({"0703600004: INV001(8,9) INV002(10,11)", "0703600005: INV002(12,13)", "0703600004: INV002(14)", ": (15,16)"}, ReportChecks.Groups(doc))
             Assert.Equal(ReportChecks.Expected(rowsIn), ReportChecks.Lines(doc))
         End Using
     End Sub

@@ -119,7 +119,7 @@ Public Class MPITests
             ReportChecks.Layout(t, Sample, rowsIn)
             Dim doc = ReportChecks.Load(MPI.GenerateXml(Rows(t)))
             ReportChecks.AssertHeader(t, "MPI", doc)
-            Assert.Equal({"0703600005: INV001(8,9) INV002(10,11)", "0703600004: INV002(12,13)", "0703600005: INV002(14)"}, ReportChecks.Groups(doc))
+            Assert.Equal({"0703600005: INV001(8,9) INV002(10,11)", "0703600004: INV002(12,13)", "0703600005: INV002(14)", ": (15,16)"}, ReportChecks.Groups(doc))
             Assert.Equal(ReportChecks.Expected(rowsIn), ReportChecks.Lines(doc))
         End Using
     End Sub
@@ -174,12 +174,13 @@ Friend Module ReportChecks
     End Function
 
     ''' <summary>
-    ''' Rows 8-14 from a good row (role A, investor INV001), each with its own Fund Id: INV001 twice,
-    ''' INV002 twice, then role B (INV002) twice, then role A (INV002) again.
+    ''' Rows 8-16 from a good row (role A, investor INV001), each with its own Fund Id: INV001 twice,
+    ''' INV002 twice, then role B (INV002) twice, role A (INV002) again, then twice no role and no investor.
     ''' </summary>
     Function GroupedRows(row As String(), roleB As String) As String()()
         Dim other = Change(row, 2, "INV002")
-        Return {row, row, other, other, Change(other, 1, roleB), Change(other, 1, roleB), other}.Select(Function(r, i) Change(r, 6, "F" & (8 + i))).ToArray()
+        Dim blank = Change(row, 1, "", 2, "", 3, "", 4, "", 5, "")
+        Return {row, row, other, other, Change(other, 1, roleB), Change(other, 1, roleB), other, blank, blank}.Select(Function(r, i) Change(r, 6, "F" & (8 + i))).ToArray()
     End Function
 
     ''' <summary>A copy of a row with (column, value) pairs changed; columns count from 1.</summary>

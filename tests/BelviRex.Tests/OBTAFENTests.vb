@@ -155,6 +155,12 @@ Public Class OBTAFENTests
                                  Function(i) i("EndInvestorId").InnerText & "=" & Texts(i, "DataGroupInfo/DataGroupDetails/@LineNo")))))
             Assert.Equal("USD,THB,USD,EUR", Texts(root, "//DataGroupDetails/CurrencyId"))
             Assert.Equal("1200,35000,500,1000", Texts(root, "//DataGroupDetails/OriginalCurrencyMarketValue"))
+
+            ' Two rows with no role and no end investor share one group.
+            Put(t.Sheet("OBTAFEN"), 12, "", "", "", "", "", "F02")
+            Put(t.Sheet("OBTAFEN"), 13, "", "", "", "", "", "F03")
+            doc.LoadXml(OBTAFEN.GenerateXml(Rows(t)))
+            Assert.Equal("12,13", Texts(doc.DocumentElement, "DF_OBTAFEN_Content/ContentRecordGroup[last()]//@LineNo"))
         End Using
     End Sub
 

@@ -85,7 +85,7 @@ Public Class OPITests
             ReportChecks.Layout(t, Sample, rowsIn)
             Dim doc = ReportChecks.Load(OPI.GenerateXml(Rows(t)))
             ReportChecks.AssertHeader(t, "OPI", doc)
-            Assert.Equal({"0703600003: INV001(8,9) INV002(10,11)", "0703600004: INV002(12,13)", "0703600003: INV002(14)"}, ReportChecks.Groups(doc))
+            Assert.Equal({"0703600003: INV001(8,9) INV002(10,11)", "0703600004: INV002(12,13)", "0703600003: INV002(14)", ": (15,16)"}, ReportChecks.Groups(doc))
             Assert.Equal(ReportChecks.Expected(rowsIn), ReportChecks.Lines(doc))
         End Using
     End Sub
