@@ -24,7 +24,7 @@ Public Class DSRTests
         Return DSR.GetDataContent(t.Workbook.Sheets, t.Sheet("DSR").Index)
     End Function
 
-    ''' <summary>The sheet's schema errors as ribbon part .4 finds them: row, message, element XML, parent XML.</summary>
+    ''' <summary>The sheet's schema errors as the ribbon's Validate XML finds them: row, message, element XML, parent XML.</summary>
     Private Shared Function SchemaErrors(t As TestHost) As String()()
         Dim xml = t.Pane.RemoveTextTimeInDate(DSR.GenerateXml_byValidation(Rows(t)))
         DSR.schemaValidationErrors = ""

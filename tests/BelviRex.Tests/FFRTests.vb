@@ -20,7 +20,7 @@ Public Class FFRTests
         Return FFR.GetDataContent(t.Workbook.Sheets, t.Sheet("FFR").Index)
     End Function
 
-    ''' <summary>The sheet's schema errors as ribbon part .4 finds them: row, message, element XML, parent XML.</summary>
+    ''' <summary>The sheet's schema errors as the ribbon's Validate XML finds them: row, message, element XML, parent XML.</summary>
     Private Shared Function SchemaErrors(t As TestHost) As String()()
         Dim xml = t.Pane.RemoveTextTimeInDate(FFR.GenerateXml_byValidation(Rows(t)))
         FFR.schemaValidationErrors = ""

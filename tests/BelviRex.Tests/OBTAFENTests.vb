@@ -27,7 +27,7 @@ Public Class OBTAFENTests
         Return OBTAFEN.GetDataContent(t.Workbook.Sheets, t.Sheet("OBTAFEN").Index)
     End Function
 
-    ''' <summary>The sheet's schema errors as ribbon part .4 finds them: row, message, element XML, parent XML.</summary>
+    ''' <summary>The sheet's schema errors as the ribbon's Validate XML finds them: row, message, element XML, parent XML.</summary>
     Private Shared Function SchemaErrors(t As TestHost) As String()()
         Dim xml = t.Pane.RemoveTextTimeInDate(OBTAFEN.GenerateXml_byValidation(Rows(t)))
         OBTAFEN.schemaValidationErrors = ""
