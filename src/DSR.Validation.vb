@@ -354,7 +354,7 @@ Partial Public Class DSR
 
             ' get SourceObject
             Dim sourceObject As System.Xml.XmlNode
-            sourceObject = CType(validationException.SourceObject, System.Xml.XmlNode)
+            sourceObject = validationException.SourceObject
 
             '' get Error header name
             Dim ErrName As String = sourceObject.OuterXml

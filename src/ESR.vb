@@ -902,7 +902,7 @@ Public Class ESR
             Dim objSourceObject As System.Xml.XmlNode
             ' When the parent is not an element, as for an attribute or the root element, the
             ' parent markup is left empty.
-            objSourceObject = DirectCast(objValidationException.SourceObject, System.Xml.XmlNode)
+            objSourceObject = objValidationException.SourceObject
             Dim sourceXml As String = objSourceObject.OuterXml
 
             Dim objSourceParent As System.Xml.XmlElement

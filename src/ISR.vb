@@ -791,7 +791,7 @@ Public Class ISR
         ' Errors whose source is not an XML node throw inside this block and are not recorded.
         Try
             Dim ex As XmlSchemaValidationException = DirectCast(e.Exception, XmlSchemaValidationException)
-            Dim currentNode As XmlNode = DirectCast(ex.SourceObject, XmlNode)
+            Dim currentNode As XmlNode = ex.SourceObject
             Dim currentNodeInnerText As String = currentNode.OuterXml
             Dim parentNode As XmlNode = currentNode.ParentNode
             Dim parentNodeInnerText As String = ""
